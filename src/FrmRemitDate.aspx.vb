@@ -171,7 +171,7 @@ Partial Class FrmRemitDate
                             ' Rows without a positive year and number are skipped.
                             If intAceYear > 0 AndAlso intAceNo > 0 Then
                                 If cbAceRemit.ToolTip <> IIf(cbAceRemit.Checked, "1", "0") Then
-                                    DB.ActPayee.DAT.actPayeeFun.UpdateAceTransferData(intAceYear, intAceNo, IIf(cbAceRemit.Checked, "1", "0"), MyWebTools.ObjCtrlTool.GetCtrlVal(gvr, "ctl_AceTransferDate"), sqlCn, sqlTran)
+                                    UpdateRemitData(intAceYear, intAceNo, IIf(cbAceRemit.Checked, "1", "0"), MyWebTools.ObjCtrlTool.GetCtrlVal(gvr, "ctl_AceTransferDate"), sqlCn, sqlTran)
                                 End If
                             End If
                         End If

@@ -1,0 +1,27 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="UI.ActPayee.Web.FrmSearch" %>
+<!DOCTYPE html>
+<html>
+<head>
+    <meta charset="utf-8" />
+    <title>查詢</title>
+    <script type="text/javascript">
+        // Hands the opener's ctl_WhereSql a fragment " And … Like '%…%'" (quotes doubled) and closes.
+        function fnSearch() {
+            var strWhere = '';
+            [['txtAceWordNum', 'aceWordNum'], ['txtAceMemo', 'aceMemo']].forEach(function (field) {
+                var strValue = document.getElementById(field[0]).value.trim();
+                if (strValue) strWhere += " And " + field[1] + " Like '%" + strValue.replace(/'/g, "''") + "%'";
+            });
+            opener.document.getElementById('ctl_WhereSql').value = strWhere;
+            window.close();
+        }
+    </script>
+</head>
+<body>
+    <form id="form1" runat="server">
+        批號 <input type="text" id="txtAceWordNum" />
+        備註 <input type="text" id="txtAceMemo" />
+        <input type="button" value="查詢" onclick="fnSearch();" />
+    </form>
+</body>
+</html>
