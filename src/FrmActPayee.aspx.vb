@@ -96,6 +96,7 @@ Partial Public Class FrmActPayee
                 CheckGrid1IndexValide()
                 If (intAddAceNo <> 0) Then '看看是不是新增狀況
                     MoveToCurrentData(intAddAceNo)
+                    DataGrid1.DataBind() '--BindFlag 已在上面處理過,新增的那筆要在這裡重新繫結才會被選到
                     intAddAceNo = 0
                 Else
                     Dim intAceYear As Integer = 0, intAceNo As Integer = 0
@@ -204,6 +205,7 @@ Partial Public Class FrmActPayee
         parWhereTxt += InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(ctl_WhereSql.Value, 0)
         parWhereTxt += strSQL
 
+        If ((parOrderTxt & "") = "") Then parOrderTxt = ctl_OrderSql.Value
         If ((parOrderTxt & "") = "") Then parOrderTxt = " aceWordNum Desc "
         Dim SourceDT As DataTable = DB.ActPayee.DAT.DAL.ActPayeeMain.GetSelectDT(intDefYear, 0, Nothing, parWhereTxt, parOrderTxt, colParameter, Nothing, Nothing, Nothing)
         Return SourceDT
@@ -382,6 +384,8 @@ Partial Public Class FrmActPayee
         BtnPrint.Disabled = False
         btnDetailPass.Enabled = True
         BtnPrint.Disabled = False '---KEY
+        ctl_DtlPassFlag.Value = "" '--明細退件結束
+        objUCActPayeeDtl.DtlPass = False
 
         If objParamBox.Get_Mode = "2" Then  '修改
             ctl_AcePassFlag.Enabled = True '----承辦人審核

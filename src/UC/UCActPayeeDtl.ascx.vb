@@ -8,8 +8,8 @@ Namespace Global.UI.ActPayee.UC
 
     ''' <summary>
     ''' The detail rows of one batch: the stored rows (actPayeeDtl) when viewing, the rows of the
-    ''' Select buffer (TableName + "Select") while adding, editing or rejecting (Pass). In Pass the
-    ''' reject ticks are open and the rows are bound once, so the ticks last until the page saves.
+    ''' Select buffer (TableName + "Select") while adding, editing (PageAction Insert/Update) or
+    ''' rejecting (DtlPass: the reject ticks are open).
     ''' </summary>
     Partial Public Class UCActPayeeDtl
         Inherits System.Web.UI.UserControl
@@ -56,14 +56,14 @@ Namespace Global.UI.ActPayee.UC
             BindData()
         End Sub
 
-        ''' <summary>Opens the reject ticks (the page calls it on every request in Pass).</summary>
+        ''' <summary>Opens the reject ticks; they stay open (DtlPass) until the page closes them.</summary>
         Public Sub EditDtlPassData()
             DtlPass = True
         End Sub
 
+        ''' <summary>With the ticks open the buffer rows are bound once, so the ticks last until the page saves.</summary>
         Private Sub UCActPayeeDtl_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
-            If PageAction <> PageAction.Pass Then
-                DtlPass = False
+            If Not DtlPass Then
                 ViewState("PassBound") = Nothing
                 BindData()
             ElseIf ViewState("PassBound") Is Nothing Then
@@ -85,7 +85,7 @@ Namespace Global.UI.ActPayee.UC
             Dim colParams As New DBBaseTool.ParameterCollection
             colParams.Add(GetSqlParameter("@parAceYear", AceYear, SqlDbType.SmallInt))
             colParams.Add(GetSqlParameter("@parAceNo", AceNo, SqlDbType.Int))
-            Dim strTable As String = If(Editing OrElse PageAction = PageAction.Pass, TableName & "Select", "actPayeeDtl")
+            Dim strTable As String = If(Editing OrElse DtlPass, TableName & "Select", "actPayeeDtl")
             gvDtl.DataSource = GetDBTable(" Select * From " & strTable & " Where aceYear=@parAceYear And aceNo=@parAceNo Order By acdNo ", colParams)
             gvDtl.DataBind()
         End Sub
