@@ -419,6 +419,7 @@ Partial Public Class FrmActPayee
     '-----------------------------------------------------------------
     Private Sub BtnAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnAdd.Click
         Me.PageAction = PageAction.Create
+        ctl_AcePassFlag.Checked = False '--新增的批次尚未審核,不沿用上一筆的審核狀態
         BtnAddStatus()
         TBSessionID.Value = System.Guid.NewGuid.ToString() '--清掉前一頁
         CheckTableName()

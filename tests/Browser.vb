@@ -50,8 +50,8 @@ Public Class Browser
             Dim strName As String = objElement.GetAttribute("name")
             If strName Is Nothing OrElse objElement.HasAttribute("disabled") Then Continue For
             If TypeOf objElement Is IHtmlSelectElement Then
-                Dim objSelect As IHtmlSelectElement = objElement
-                colFields(strName) = If(objSelect.SelectedOptions.FirstOrDefault(), objSelect.Options.FirstOrDefault())?.Value
+                Dim objOption = If(CType(objElement, IHtmlSelectElement).SelectedOptions.FirstOrDefault(), CType(objElement, IHtmlSelectElement).Options.FirstOrDefault())
+                If objOption IsNot Nothing Then colFields(strName) = objOption.Value
             ElseIf TypeOf objElement Is IHtmlInputElement Then
                 Dim objInput As IHtmlInputElement = objElement
                 Select Case objInput.Type
@@ -75,7 +75,10 @@ Public Class Browser
         For Each objField In colFields
             objContent.Add(New StringContent(objField.Value), objField.Key)
         Next
-        objContent.Add(New ByteArrayContent(parFile), FieldName(parFileId), parFileName)
+        ' As a browser sends it, with filename="" when no file is chosen.
+        Dim objFile As New ByteArrayContent(parFile)
+        objFile.Headers.ContentDisposition = New Headers.ContentDispositionHeaderValue("form-data") With {.Name = """" & FieldName(parFileId) & """", .FileName = """" & parFileName & """"}
+        objContent.Add(objFile)
         Return Load(objClient.PostAsync(objTarget, objContent).Result)
     End Function
 
