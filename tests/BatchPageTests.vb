@@ -5,6 +5,7 @@ Public Class BatchPageTests
     <Fact>
     Public Sub ListFiltersPagesAndSortsTheBatchesOfTheYear()
         Dim objBrowser As New Browser(1)
+        Assert.Equal("/FrmActPayee.aspx", objBrowser.Url.AbsolutePath)
         For I As Integer = 1 To 11
             AddBatch(objBrowser, "L" & I.ToString("00"), "115/01/0" & (I Mod 9 + 1))
         Next

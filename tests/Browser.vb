@@ -18,10 +18,10 @@ Public Class Browser
     Public Property Url As Uri
     Public Property Document As IHtmlDocument
 
-    ''' <summary>Signs in through the sign-in stand-in, for year 115 and the month given.</summary>
+    ''' <summary>Opens FrmActPayee, which sends it to the sign-in stand-in; signs in for year 115 and the month given.</summary>
     Public Sub New(Optional ByVal intMonth As Integer = 3)
         objClient = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer}) With {.BaseAddress = SiteUrl}
-        Open("SignIn.axd")
+        Open("FrmActPayee.aspx")
         Submit(New Dictionary(Of String, String) From {{"user", "tester"}, {"year", "115"}, {"month", intMonth.ToString}})
     End Sub
 

@@ -10,62 +10,63 @@ Imports System.Threading
 Imports Npgsql
 
 Module Program
-    Public PgConn As String, DbName As String
+    Public PgConnectionString As String, DatabaseName As String
 
-    Sub Main(args As String())
+    ''' <summary>Reads the settings, creates the database on first start, then serves TDS clients, one thread each.</summary>
+    Sub Main(ByVal parArgs As String())
         Encoding.RegisterProvider(CodePagesEncodingProvider.Instance)
-        Dim sf = Path.GetFullPath(If(args.Length > 0, args(0), "settings.json"))
-        Dim js = JsonDocument.Parse(File.ReadAllText(sf)).RootElement, port = js.GetProperty("Port").GetInt32()
-        PgConn = js.GetProperty("PostgreSQL").GetString()
-        Dim cb As New NpgsqlConnectionStringBuilder(PgConn)
-        DbName = cb.Database : cb.Database = "postgres"
+        Dim strSettingsFile = Path.GetFullPath(If(parArgs.Length > 0, parArgs(0), "settings.json"))
+        Dim objSettings = JsonDocument.Parse(File.ReadAllText(strSettingsFile)).RootElement, intPort = objSettings.GetProperty("Port").GetInt32()
+        PgConnectionString = objSettings.GetProperty("PostgreSQL").GetString()
+        Dim objAdminConnString As New NpgsqlConnectionStringBuilder(PgConnectionString) ' the same server's "postgres" database
+        DatabaseName = objAdminConnString.Database : objAdminConnString.Database = "postgres"
         ' the scripts are always read, so result columns get their spelling even when nothing runs
-        Dim scripts = js.GetProperty("Scripts").EnumerateArray().Select(Function(e) File.ReadAllText(e.GetString())).ToList()
-        scripts.ForEach(Sub(s) TSql.Tokens(s))
-        Dim created As Boolean
-        Using c As New NpgsqlConnection(cb.ConnectionString)
-            c.Open()
-            Using q As New NpgsqlCommand("SELECT 1 FROM pg_database WHERE datname = @n", c)
-                q.Parameters.AddWithValue("n", DbName)
-                created = q.ExecuteScalar() Is Nothing
+        Dim colScripts = objSettings.GetProperty("Scripts").EnumerateArray().Select(Function(objPath) File.ReadAllText(objPath.GetString())).ToList()
+        colScripts.ForEach(Sub(strScript) TSql.Tokenize(strScript))
+        Dim bolCreated As Boolean
+        Using objConn As New NpgsqlConnection(objAdminConnString.ConnectionString)
+            objConn.Open()
+            Using objCmd As New NpgsqlCommand("SELECT 1 FROM pg_database WHERE datname = @n", objConn)
+                objCmd.Parameters.AddWithValue("n", DatabaseName)
+                bolCreated = objCmd.ExecuteScalar() Is Nothing
             End Using
-            If created Then Run(c, "CREATE DATABASE """ & DbName & """")
+            If bolCreated Then RunStatement(objConn, "CREATE DATABASE """ & DatabaseName & """")
         End Using
-        If created Then
+        If bolCreated Then
             Try
-                Using c As New NpgsqlConnection(PgConn)
-                    c.Open()
-                    Run(c, File.ReadAllText(Path.Combine(Path.GetDirectoryName(sf), "prelude.sql")))
-                    For Each s In scripts
-                        For Each chunk In Regex.Split(s, "^[ \t]*GO[ \t]*\r?$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
-                            For Each st In TSql.Translate(chunk) : Run(c, st) : Next
+                Using objConn As New NpgsqlConnection(PgConnectionString)
+                    objConn.Open()
+                    RunStatement(objConn, File.ReadAllText(Path.Combine(Path.GetDirectoryName(strSettingsFile), "prelude.sql")))
+                    For Each strScript In colScripts
+                        For Each strBatch In Regex.Split(strScript, "^[ \t]*GO[ \t]*\r?$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+                            For Each strStatement In TSql.TranslateBatch(strBatch) : RunStatement(objConn, strStatement) : Next
                         Next
                     Next
                 End Using
             Catch ex As Exception
                 Console.Error.WriteLine("schema scripts failed, database dropped: " & ex.Message)
                 NpgsqlConnection.ClearAllPools()
-                Using c As New NpgsqlConnection(cb.ConnectionString)
-                    c.Open() : Run(c, "DROP DATABASE """ & DbName & """")
+                Using objConn As New NpgsqlConnection(objAdminConnString.ConnectionString)
+                    objConn.Open() : RunStatement(objConn, "DROP DATABASE """ & DatabaseName & """")
                 End Using
                 Environment.Exit(1)
             End Try
         End If
-        Dim l As New TcpListener(IPAddress.Loopback, port)
-        l.Start()
-        Console.WriteLine("listening on 127.0.0.1:" & port)
+        Dim objListener As New TcpListener(IPAddress.Loopback, intPort)
+        objListener.Start()
+        Console.WriteLine("listening on 127.0.0.1:" & intPort)
         Do
-            Dim cl = l.AcceptTcpClient()
-            Dim th As New Thread(Sub() Call New Session(cl).Run()) With {.IsBackground = True}
-            th.Start()
+            Dim objClient = objListener.AcceptTcpClient()
+            Dim objThread As New Thread(Sub() Call New Session(objClient).Run()) With {.IsBackground = True}
+            objThread.Start()
         Loop
     End Sub
 
-    Sub Run(c As NpgsqlConnection, sql As String)
+    Sub RunStatement(ByVal parConn As NpgsqlConnection, ByVal parSql As String)
         Try
-            Using q As New NpgsqlCommand(sql, c) : q.ExecuteNonQuery() : End Using
+            Using objCmd As New NpgsqlCommand(parSql, parConn) : objCmd.ExecuteNonQuery() : End Using
         Catch ex As Exception
-            Throw New Exception(ex.Message & vbLf & "in: " & sql, ex)
+            Throw New Exception(ex.Message & vbLf & "in: " & parSql, ex)
         End Try
     End Sub
 End Module

@@ -4,186 +4,190 @@ Imports System.Text
 
 Module TSql
     ' lower-case name -> the spelling last seen in any SQL text, to name result columns
-    Public ReadOnly Names As New ConcurrentDictionary(Of String, String)
-    ReadOnly Rep As New Dictionary(Of String, String) From {
+    Public ReadOnly Spellings As New ConcurrentDictionary(Of String, String)
+    ReadOnly Replacements As New Dictionary(Of String, String) From {
         {"nvarchar", "varchar"}, {"nchar", "char"}, {"ntext", "text"}, {"datetime", "timestamp"},
         {"smalldatetime", "timestamp"}, {"money", "numeric(19,4)"}, {"tinyint", "smallint"},
         {"float", "double precision"}, {"bit", "boolean"}, {"isnull", "COALESCE"},
         {"clustered", ""}, {"nonclustered", ""}}
 
-    Function Col(n As String) As String
-        Dim s As String = Nothing
-        Return If(Names.TryGetValue(n, s), s, n)
+    Function ColumnName(ByVal parName As String) As String
+        Dim strSpelling As String = Nothing
+        Return If(Spellings.TryGetValue(parName, strSpelling), strSpelling, parName)
     End Function
 
-    Function Lo(s As String) As String ' lower-cases ASCII letters only
-        Dim c = s.ToCharArray()
-        For i = 0 To c.Length - 1
-            If c(i) >= "A"c AndAlso c(i) <= "Z"c Then c(i) = ChrW(AscW(c(i)) + 32)
+    Function LowerAscii(ByVal parText As String) As String ' lower-cases ASCII letters only
+        Dim chrText = parText.ToCharArray()
+        For intIndex = 0 To chrText.Length - 1
+            If chrText(intIndex) >= "A"c AndAlso chrText(intIndex) <= "Z"c Then chrText(intIndex) = ChrW(AscW(chrText(intIndex)) + 32)
         Next
-        Return New String(c)
+        Return New String(chrText)
     End Function
 
-    Sub Note(n As String)
-        If n <> "" AndAlso n(0) <> "@"c AndAlso Not Char.IsDigit(n(0)) Then Names(Lo(n)) = n
+    Sub NoteSpelling(ByVal parName As String)
+        If parName <> "" AndAlso parName(0) <> "@"c AndAlso Not Char.IsDigit(parName(0)) Then Spellings(LowerAscii(parName)) = parName
     End Sub
 
-    Function IsW(c As Char) As Boolean
-        Return Char.IsLetterOrDigit(c) OrElse "_@#$".Contains(c)
+    Function IsWordChar(ByVal parChar As Char) As Boolean
+        Return Char.IsLetterOrDigit(parChar) OrElse "_@#$".Contains(parChar)
     End Function
 
-    Function Blank(t As String) As Boolean
-        Return Char.IsWhiteSpace(t(0)) OrElse t.StartsWith("--") OrElse t.StartsWith("/*")
+    Function IsBlank(ByVal parToken As String) As Boolean
+        Return Char.IsWhiteSpace(parToken(0)) OrElse parToken.StartsWith("--") OrElse parToken.StartsWith("/*")
     End Function
 
     ' value of a token for comparisons: quotes dropped, lower case
-    Function V(t As String) As String
-        Return Lo(t.Trim(""""c))
+    Function TokenValue(ByVal parToken As String) As String
+        Return LowerAscii(parToken.Trim(""""c))
     End Function
 
-    Function Tokens(s As String) As List(Of String)
-        Dim t As New List(Of String), i = 0, n = s.Length
-        While i < n
-            Dim c = s(i), j = i + 1, nx = If(j < n, s(j), " "c)
-            If Char.IsWhiteSpace(c) Then
-                While j < n AndAlso Char.IsWhiteSpace(s(j)) : j += 1 : End While
-            ElseIf c = "-"c AndAlso nx = "-"c Then
-                j = s.IndexOf(vbLf, i) : If j < 0 Then j = n
-            ElseIf c = "/"c AndAlso nx = "*"c Then
-                j = s.IndexOf("*/", i + 2) + 2 : If j < 2 Then j = n
-            ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso nx = "'"c) Then
-                If c <> "'"c Then i = j : j += 1 ' N'..' -> '..'
+    ''' <summary>Splits T-SQL text into tokens (blanks and comments kept), noting each name's spelling.</summary>
+    Function Tokenize(ByVal parSql As String) As List(Of String)
+        Dim colTokens As New List(Of String), intStart = 0, intLength = parSql.Length
+        While intStart < intLength
+            Dim chrCurrent = parSql(intStart), intEnd = intStart + 1, chrNext = If(intEnd < intLength, parSql(intEnd), " "c)
+            If Char.IsWhiteSpace(chrCurrent) Then
+                While intEnd < intLength AndAlso Char.IsWhiteSpace(parSql(intEnd)) : intEnd += 1 : End While
+            ElseIf chrCurrent = "-"c AndAlso chrNext = "-"c Then
+                intEnd = parSql.IndexOf(vbLf, intStart) : If intEnd < 0 Then intEnd = intLength
+            ElseIf chrCurrent = "/"c AndAlso chrNext = "*"c Then
+                intEnd = parSql.IndexOf("*/", intStart + 2) + 2 : If intEnd < 2 Then intEnd = intLength
+            ElseIf chrCurrent = "'"c OrElse ((chrCurrent = "N"c OrElse chrCurrent = "n"c) AndAlso chrNext = "'"c) Then
+                If chrCurrent <> "'"c Then intStart = intEnd : intEnd += 1 ' N'..' -> '..'
                 Do
-                    j = s.IndexOf("'"c, j) + 1
-                    If j = 0 Then j = n : Exit Do
-                    If j < n AndAlso s(j) = "'"c Then j += 1 Else Exit Do
+                    intEnd = parSql.IndexOf("'"c, intEnd) + 1
+                    If intEnd = 0 Then intEnd = intLength : Exit Do
+                    If intEnd < intLength AndAlso parSql(intEnd) = "'"c Then intEnd += 1 Else Exit Do
                 Loop
-            ElseIf c = "["c OrElse c = """"c Then
-                j = s.IndexOf(If(c = "["c, "]"c, """"c), j) + 1 : If j = 0 Then j = n
-                Dim nm = s.Substring(i + 1, Math.Max(j - i - 2, 0))
-                Note(nm) : t.Add("""" & Lo(nm) & """") : i = j : Continue While
-            ElseIf IsW(c) Then
-                While j < n AndAlso IsW(s(j)) : j += 1 : End While
-                Note(s.Substring(i, j - i))
+            ElseIf chrCurrent = "["c OrElse chrCurrent = """"c Then
+                intEnd = parSql.IndexOf(If(chrCurrent = "["c, "]"c, """"c), intEnd) + 1 : If intEnd = 0 Then intEnd = intLength
+                Dim strName = parSql.Substring(intStart + 1, Math.Max(intEnd - intStart - 2, 0))
+                NoteSpelling(strName) : colTokens.Add("""" & LowerAscii(strName) & """") : intStart = intEnd : Continue While
+            ElseIf IsWordChar(chrCurrent) Then
+                While intEnd < intLength AndAlso IsWordChar(parSql(intEnd)) : intEnd += 1 : End While
+                NoteSpelling(parSql.Substring(intStart, intEnd - intStart))
             End If
-            t.Add(s.Substring(i, j - i)) : i = j
+            colTokens.Add(parSql.Substring(intStart, intEnd - intStart)) : intStart = intEnd
         End While
-        Return t
+        Return colTokens
     End Function
 
-    Function NextNb(t As List(Of String), i As Integer) As Integer
-        i += 1
-        While i < t.Count AndAlso Blank(t(i)) : i += 1 : End While
-        Return i
+    Function NextNonBlank(ByVal parTokens As List(Of String), ByVal parIndex As Integer) As Integer
+        parIndex += 1
+        While parIndex < parTokens.Count AndAlso IsBlank(parTokens(parIndex)) : parIndex += 1 : End While
+        Return parIndex
     End Function
 
-    Function At(t As List(Of String), i As Integer) As String
-        Return If(i < t.Count, V(t(i)), "")
+    Function ValueAt(ByVal parTokens As List(Of String), ByVal parIndex As Integer) As String
+        Return If(parIndex < parTokens.Count, TokenValue(parTokens(parIndex)), "")
     End Function
 
-    ' T-SQL tokens -> PostgreSQL text; sb maps @parameters to replacement text
-    Function Tr(t As List(Of String), Optional sb As Dictionary(Of String, String) = Nothing) As String
-        Dim o As New StringBuilder, i = 0
-        While i < t.Count
-            Dim w = V(t(i)), k = NextNb(t, i), r As String = Nothing
-            If w = "dbo" AndAlso At(t, k) = "." Then
-                i = k + 1 : Continue While
-            ElseIf (w = "varchar" OrElse w = "nvarchar") AndAlso At(t, k) = "(" AndAlso At(t, NextNb(t, k)) = "max" Then
-                o.Append("text") : i = NextNb(t, NextNb(t, k)) + 1 : Continue While
-            ElseIf w = "identity" Then
-                o.Append("GENERATED BY DEFAULT AS IDENTITY") : i += 1
-                If At(t, k) = "(" Then i = t.IndexOf(")", k) + 1
+    ''' <summary>T-SQL tokens -> PostgreSQL text; parSubstitutes maps @parameters to replacement text.</summary>
+    Function TranslateTokens(ByVal parTokens As List(Of String), Optional ByVal parSubstitutes As Dictionary(Of String, String) = Nothing) As String
+        Dim objText As New StringBuilder, intIndex = 0
+        While intIndex < parTokens.Count
+            Dim strWord = TokenValue(parTokens(intIndex)), intNext = NextNonBlank(parTokens, intIndex), strReplacement As String = Nothing
+            If strWord = "dbo" AndAlso ValueAt(parTokens, intNext) = "." Then
+                intIndex = intNext + 1 : Continue While
+            ElseIf (strWord = "varchar" OrElse strWord = "nvarchar") AndAlso ValueAt(parTokens, intNext) = "(" AndAlso ValueAt(parTokens, NextNonBlank(parTokens, intNext)) = "max" Then
+                objText.Append("text") : intIndex = NextNonBlank(parTokens, NextNonBlank(parTokens, intNext)) + 1 : Continue While
+            ElseIf strWord = "identity" Then
+                objText.Append("GENERATED BY DEFAULT AS IDENTITY") : intIndex += 1
+                If ValueAt(parTokens, intNext) = "(" Then intIndex = parTokens.IndexOf(")", intNext) + 1
                 Continue While
-            ElseIf sb IsNot Nothing AndAlso sb.TryGetValue(w, r) Then
-                o.Append(r)
-            ElseIf t(i)(0) <> """"c AndAlso Rep.TryGetValue(w, r) Then
-                o.Append(r)
+            ElseIf parSubstitutes IsNot Nothing AndAlso parSubstitutes.TryGetValue(strWord, strReplacement) Then
+                objText.Append(strReplacement)
+            ElseIf parTokens(intIndex)(0) <> """"c AndAlso Replacements.TryGetValue(strWord, strReplacement) Then
+                objText.Append(strReplacement)
             Else
-                o.Append(t(i))
+                objText.Append(parTokens(intIndex))
             End If
-            i += 1
+            intIndex += 1
         End While
-        Return o.ToString()
+        Return objText.ToString()
     End Function
 
-    Function Split(t As List(Of String), sep As String) As List(Of List(Of String))
-        Dim r As New List(Of List(Of String)) From {New List(Of String)}, d = 0
-        For Each x In t
-            If x = "(" Then d += 1
-            If x = ")" Then d -= 1
-            If x = sep AndAlso d = 0 Then r.Add(New List(Of String)) Else r.Last().Add(x)
+    ' splits on parSeparator tokens outside parentheses
+    Function SplitTokens(ByVal parTokens As List(Of String), ByVal parSeparator As String) As List(Of List(Of String))
+        Dim colParts As New List(Of List(Of String)) From {New List(Of String)}, intDepth = 0
+        For Each strToken In parTokens
+            If strToken = "(" Then intDepth += 1
+            If strToken = ")" Then intDepth -= 1
+            If strToken = parSeparator AndAlso intDepth = 0 Then colParts.Add(New List(Of String)) Else colParts.Last().Add(strToken)
         Next
-        Return r
+        Return colParts
     End Function
 
-    Function Nb(t As List(Of String)) As List(Of String)
-        Return t.Where(Function(x) Not Blank(x)).Select(Function(x) V(x)).ToList()
+    Function NonBlankValues(ByVal parTokens As List(Of String)) As List(Of String)
+        Return parTokens.Where(Function(strToken) Not IsBlank(strToken)).Select(Function(strToken) TokenValue(strToken)).ToList()
     End Function
 
-    ' one T-SQL batch -> PostgreSQL statements
-    Function Translate(sql As String) As List(Of String)
-        Dim t = Tokens(sql), w = Nb(t), r As New List(Of String)
-        If w.Count > 1 AndAlso w(0) = "create" AndAlso {"function", "proc", "procedure"}.Contains(w(1)) Then Return Routine(t)
-        For Each s In Split(t, ";")
-            w = Nb(s)
-            If w.Count = 0 OrElse w(0) = "set" OrElse w(0) = "use" Then Continue For
-            r.Add(Tr(s))
+    ''' <summary>One T-SQL batch -> PostgreSQL statements.</summary>
+    Function TranslateBatch(ByVal parSql As String) As List(Of String)
+        Dim colTokens = Tokenize(parSql), colWords = NonBlankValues(colTokens), colStatements As New List(Of String)
+        If colWords.Count > 1 AndAlso colWords(0) = "create" AndAlso {"function", "proc", "procedure"}.Contains(colWords(1)) Then Return TranslateRoutine(colTokens)
+        For Each colStatement In SplitTokens(colTokens, ";")
+            colWords = NonBlankValues(colStatement)
+            If colWords.Count = 0 OrElse colWords(0) = "set" OrElse colWords(0) = "use" Then Continue For
+            colStatements.Add(TranslateTokens(colStatement))
         Next
-        Return r
+        Return colStatements
     End Function
 
-    ' CREATE FUNCTION f(@p type) RETURNS TABLE AS RETURN (select) | CREATE PROC p @a type, ... AS statements
-    Function Routine(t As List(Of String)) As List(Of String)
-        Dim i = NextNb(t, NextNb(t, -1)), name = NextNb(t, i)
-        If At(t, name) = "dbo" Then name = NextNb(t, NextNb(t, name))
-        Dim isFn = At(t, i) = "function", a = NextNb(t, name), b As Integer, d = 0, bs As Integer
-        ' parameters: tokens a to b (exclusive); body from bs
-        If isFn Then
-            b = a
-            Do : If t(b) = "(" Then d += 1
-                If t(b) = ")" Then d -= 1
-                b += 1
-            Loop Until d = 0
-            a += 1 : b -= 1 : bs = b
+    ''' <summary>CREATE FUNCTION f(@p type) RETURNS TABLE AS RETURN (select) | CREATE PROC p @a type, ... AS statements</summary>
+    Function TranslateRoutine(ByVal parTokens As List(Of String)) As List(Of String)
+        Dim intKind = NextNonBlank(parTokens, NextNonBlank(parTokens, -1)), intName = NextNonBlank(parTokens, intKind)
+        If ValueAt(parTokens, intName) = "dbo" Then intName = NextNonBlank(parTokens, NextNonBlank(parTokens, intName))
+        Dim bolIsFunction = ValueAt(parTokens, intKind) = "function", intParamStart = NextNonBlank(parTokens, intName), intParamEnd As Integer, intDepth = 0, intBodyStart As Integer
+        ' parameters: tokens intParamStart to intParamEnd (exclusive); body from intBodyStart
+        If bolIsFunction Then
+            intParamEnd = intParamStart
+            Do : If parTokens(intParamEnd) = "(" Then intDepth += 1
+                If parTokens(intParamEnd) = ")" Then intDepth -= 1
+                intParamEnd += 1
+            Loop Until intDepth = 0
+            intParamStart += 1 : intParamEnd -= 1 : intBodyStart = intParamEnd
         Else
-            b = a
-            While b < t.Count AndAlso Not (At(t, b) = "as" AndAlso d = 0)
-                If t(b) = "(" Then d += 1
-                If t(b) = ")" Then d -= 1
-                b += 1
+            intParamEnd = intParamStart
+            While intParamEnd < parTokens.Count AndAlso Not (ValueAt(parTokens, intParamEnd) = "as" AndAlso intDepth = 0)
+                If parTokens(intParamEnd) = "(" Then intDepth += 1
+                If parTokens(intParamEnd) = ")" Then intDepth -= 1
+                intParamEnd += 1
             End While
-            bs = b + 1
-            If At(t, a) = "(" Then a += 1 : b = t.LastIndexOf(")", b)
+            intBodyStart = intParamEnd + 1
+            If ValueAt(parTokens, intParamStart) = "(" Then intParamStart += 1 : intParamEnd = parTokens.LastIndexOf(")", intParamEnd)
         End If
-        Dim ps As New List(Of String), s1 As New Dictionary(Of String, String), s2 As New Dictionary(Of String, String)
-        For Each p In Split(t.GetRange(a, Math.Max(b - a, 0)), ",")
-            Dim pt = p.Where(Function(x) Not Blank(x)).ToList()
-            If pt.Count = 0 Then Continue For
-            Dim eq = pt.IndexOf("="), ty = Tr(pt.GetRange(1, If(eq > 0, eq, pt.Count) - 1)).Trim()
-            ps.Add(pt(0).Substring(1) & " " & ty)
-            s1(V(pt(0))) = "NULL::" & ty : s2(V(pt(0))) = "$" & ps.Count
+        ' colNullArgs: @p -> NULL::type (for the row view); colPositionalArgs: @p -> $n (in the function body)
+        Dim colParamDefs As New List(Of String), colNullArgs As New Dictionary(Of String, String), colPositionalArgs As New Dictionary(Of String, String)
+        For Each colParam In SplitTokens(parTokens.GetRange(intParamStart, Math.Max(intParamEnd - intParamStart, 0)), ",")
+            Dim colParamTokens = colParam.Where(Function(strToken) Not IsBlank(strToken)).ToList()
+            If colParamTokens.Count = 0 Then Continue For
+            Dim intEquals = colParamTokens.IndexOf("="), strType = TranslateTokens(colParamTokens.GetRange(1, If(intEquals > 0, intEquals, colParamTokens.Count) - 1)).Trim()
+            colParamDefs.Add(colParamTokens(0).Substring(1) & " " & strType)
+            colNullArgs(TokenValue(colParamTokens(0))) = "NULL::" & strType : colPositionalArgs(TokenValue(colParamTokens(0))) = "$" & colParamDefs.Count
         Next
-        Dim body = t.GetRange(bs, t.Count - bs), bw = Nb(body), fname = Tr(t.GetRange(name, 1)), sig = fname & "(" & String.Join(", ", ps) & ")"
-        If isFn Then
-            Dim rt = body.FindIndex(Function(x) V(x) = "return")
-            body = body.GetRange(rt + 1, body.Count - rt - 1)
-            Dim o = body.FindIndex(Function(x) Not Blank(x)), c = body.FindLastIndex(Function(x) Not Blank(x))
-            If body(o) = "(" AndAlso body(c) = ")" Then body = body.GetRange(o + 1, c - o - 1)
-            Dim vw = """" & V(fname) & "__row"""
-            Return New List(Of String) From {"CREATE VIEW " & vw & " AS " & Tr(body, s1),
-                "CREATE FUNCTION " & sig & " RETURNS SETOF " & vw & " LANGUAGE sql STABLE AS $tsql$ " & Tr(body, s2) & " $tsql$"}
+        Dim colBody = parTokens.GetRange(intBodyStart, parTokens.Count - intBodyStart), colBodyWords = NonBlankValues(colBody),
+            strFuncName = TranslateTokens(parTokens.GetRange(intName, 1)), strSignature = strFuncName & "(" & String.Join(", ", colParamDefs) & ")"
+        If bolIsFunction Then
+            Dim intReturn = colBody.FindIndex(Function(strToken) TokenValue(strToken) = "return")
+            colBody = colBody.GetRange(intReturn + 1, colBody.Count - intReturn - 1)
+            Dim intFirst = colBody.FindIndex(Function(strToken) Not IsBlank(strToken)), intLast = colBody.FindLastIndex(Function(strToken) Not IsBlank(strToken))
+            If colBody(intFirst) = "(" AndAlso colBody(intLast) = ")" Then colBody = colBody.GetRange(intFirst + 1, intLast - intFirst - 1)
+            Dim strView = """" & TokenValue(strFuncName) & "__row"""
+            Return New List(Of String) From {"CREATE VIEW " & strView & " AS " & TranslateTokens(colBody, colNullArgs),
+                "CREATE FUNCTION " & strSignature & " RETURNS SETOF " & strView & " LANGUAGE sql STABLE AS $tsql$ " & TranslateTokens(colBody, colPositionalArgs) & " $tsql$"}
         End If
-        If bw.Count > 1 AndAlso bw(0) = "begin" AndAlso bw.Last() = "end" Then
-            Dim bg = body.FindIndex(Function(x) V(x) = "begin"), en = body.FindLastIndex(Function(x) V(x) = "end")
-            body = body.GetRange(bg + 1, en - bg - 1)
+        If colBodyWords.Count > 1 AndAlso colBodyWords(0) = "begin" AndAlso colBodyWords.Last() = "end" Then
+            Dim intBegin = colBody.FindIndex(Function(strToken) TokenValue(strToken) = "begin"), intEnd = colBody.FindLastIndex(Function(strToken) TokenValue(strToken) = "end")
+            colBody = colBody.GetRange(intBegin + 1, intEnd - intBegin - 1)
         End If
         ' a PostgreSQL function returning the rows its statements changed (ExecuteNonQuery's count)
-        Dim pl As New StringBuilder("#variable_conflict use_column" & vbLf & "DECLARE ts_n bigint := 0; ts_c bigint; BEGIN ")
-        For Each s In Split(body, ";")
-            bw = Nb(s)
-            If bw.Count = 0 OrElse bw(0) = "set" Then Continue For
-            pl.Append(Tr(s, s2) & "; GET DIAGNOSTICS ts_c = ROW_COUNT; ts_n := ts_n + ts_c; ")
+        Dim objPlpgsql As New StringBuilder("#variable_conflict use_column" & vbLf & "DECLARE ts_n bigint := 0; ts_c bigint; BEGIN ")
+        For Each colStatement In SplitTokens(colBody, ";")
+            colBodyWords = NonBlankValues(colStatement)
+            If colBodyWords.Count = 0 OrElse colBodyWords(0) = "set" Then Continue For
+            objPlpgsql.Append(TranslateTokens(colStatement, colPositionalArgs) & "; GET DIAGNOSTICS ts_c = ROW_COUNT; ts_n := ts_n + ts_c; ")
         Next
-        Return New List(Of String) From {"CREATE FUNCTION " & sig & " RETURNS bigint LANGUAGE plpgsql AS $tsql$ " & pl.ToString() & "RETURN ts_n; END $tsql$"}
+        Return New List(Of String) From {"CREATE FUNCTION " & strSignature & " RETURNS bigint LANGUAGE plpgsql AS $tsql$ " & objPlpgsql.ToString() & "RETURN ts_n; END $tsql$"}
     End Function
 End Module

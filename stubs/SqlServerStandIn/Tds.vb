@@ -8,352 +8,374 @@ Imports System.Text.RegularExpressions
 Imports Npgsql
 Imports NpgsqlTypes
 
-Class Buf
+' a response being built: little-endian numbers, UCS-2 text
+Class PacketWriter
     Inherits MemoryStream
-    Function B(ParamArray v As Byte()) As Buf
-        Write(v, 0, v.Length) : Return Me
+    Function WriteBytes(ParamArray parBytes As Byte()) As PacketWriter
+        Write(parBytes, 0, parBytes.Length) : Return Me
     End Function
-    Function U2(v As Integer) As Buf
-        Return B(v And 255, (v >> 8) And 255)
+    Function WriteUInt16(ByVal parValue As Integer) As PacketWriter
+        Return WriteBytes(parValue And 255, (parValue >> 8) And 255)
     End Function
-    Function I4(v As Long) As Buf
-        Write(BitConverter.GetBytes(v), 0, 4) : Return Me
+    Function WriteInt32(ByVal parValue As Long) As PacketWriter
+        Write(BitConverter.GetBytes(parValue), 0, 4) : Return Me
     End Function
-    Function I8(v As Long) As Buf
-        Return B(BitConverter.GetBytes(v))
+    Function WriteInt64(ByVal parValue As Long) As PacketWriter
+        Return WriteBytes(BitConverter.GetBytes(parValue))
     End Function
-    Function S(v As String) As Buf
-        Return B(Encoding.Unicode.GetBytes(v))
+    Function WriteUnicode(ByVal parText As String) As PacketWriter
+        Return WriteBytes(Encoding.Unicode.GetBytes(parText))
     End Function
-    Function BV(v As String) As Buf
-        Return B(v.Length).S(v)
+    ' B_VARCHAR: a length byte (in characters), then the text
+    Function WriteBVarChar(ByVal parText As String) As PacketWriter
+        Return WriteBytes(parText.Length).WriteUnicode(parText)
     End Function
 End Class
 
+' one client connection: reads TDS messages, answers each with one response message
 Class Session
     ' Chinese_Taiwan_Stroke_CI_AS: LCID 0x0404 (code page 950), case/kana/width insensitive
-    Shared ReadOnly Coll As Byte() = {4, 4, &HD0, 0, 0}
+    Shared ReadOnly Collation As Byte() = {4, 4, &HD0, 0, 0}
     Shared ReadOnly Big5 As Encoding = Encoding.GetEncoding(950)
-    ReadOnly cl As TcpClient, ns As NetworkStream
-    Dim pg As NpgsqlConnection, tx As NpgsqlTransaction, txn As Long, psize As Integer = 4096, pid As Integer
-    Dim o As Buf, d As Byte(), p As Integer
+    ReadOnly objClient As TcpClient, objStream As NetworkStream
+    Dim objPgConn As NpgsqlConnection, objTransaction As NpgsqlTransaction, lngTransactionId As Long, intPacketSize As Integer = 4096, intPacketId As Integer
+    ' the response being built, and the request message being read at intPos
+    Dim objResponse As PacketWriter, bytRequest As Byte(), intPos As Integer
 
-    Sub New(c As TcpClient)
-        cl = c : ns = c.GetStream()
+    Sub New(ByVal parClient As TcpClient)
+        objClient = parClient : objStream = parClient.GetStream()
     End Sub
 
-    Function Fill(b As Byte()) As Boolean
-        Dim n = 0
-        While n < b.Length
-            Dim k = ns.Read(b, n, b.Length - n)
-            If k <= 0 Then Return False
-            n += k
+    ' reads exactly parBuffer.Length bytes; False when the client has gone
+    Function ReadFully(ByVal parBuffer As Byte()) As Boolean
+        Dim intRead = 0
+        While intRead < parBuffer.Length
+            Dim intCount = objStream.Read(parBuffer, intRead, parBuffer.Length - intRead)
+            If intCount <= 0 Then Return False
+            intRead += intCount
         End While
         Return True
     End Function
 
+    ''' <summary>Reads messages (packets joined up to end-of-message), dispatches them on type, sends the responses.</summary>
     Sub Run()
         Try
-            Dim h(7) As Byte
+            ' packet header: type, status (1 end of message, 8 reset connection), length (big-endian, header included), SPID, packet id, window
+            Dim bytHeader(7) As Byte
             Do
-                Dim m As New MemoryStream, t = -1, st = 0
+                Dim objMessage As New MemoryStream, intType = -1, intStatus = 0
                 Do
-                    If Not Fill(h) Then Return
-                    If t < 0 Then t = h(0) : st = h(1)
-                    Dim b(h(2) * 256 + h(3) - 9) As Byte
-                    If Not Fill(b) Then Return
-                    m.Write(b, 0, b.Length)
-                Loop Until (h(1) And 1) <> 0
-                d = m.ToArray() : p = 0 : o = New Buf
-                If (st And 8) <> 0 AndAlso tx IsNot Nothing Then tx.Rollback() : tx = Nothing
-                If t = 1 OrElse t = 3 OrElse t = 14 Then p = BitConverter.ToInt32(d, 0) ' ALL_HEADERS
-                Select Case t
+                    If Not ReadFully(bytHeader) Then Return
+                    If intType < 0 Then intType = bytHeader(0) : intStatus = bytHeader(1)
+                    Dim bytPayload(bytHeader(2) * 256 + bytHeader(3) - 9) As Byte
+                    If Not ReadFully(bytPayload) Then Return
+                    objMessage.Write(bytPayload, 0, bytPayload.Length)
+                Loop Until (bytHeader(1) And 1) <> 0
+                bytRequest = objMessage.ToArray() : intPos = 0 : objResponse = New PacketWriter
+                ' reset connection (a pooled connection reused): roll back what its last user left open
+                If (intStatus And 8) <> 0 AndAlso objTransaction IsNot Nothing Then objTransaction.Rollback() : objTransaction = Nothing
+                If intType = 1 OrElse intType = 3 OrElse intType = 14 Then intPos = BitConverter.ToInt32(bytRequest, 0) ' ALL_HEADERS
+                Select Case intType
                     Case 18 ' PRELOGIN: VERSION 11.0.2100, ENCRYPTION NOT_SUP, INSTOPT, THREADID, MARS off
-                        o.B(0, 0, 26, 0, 6, 1, 0, 32, 0, 1, 2, 0, 33, 0, 1, 3, 0, 34, 0, 4, 4, 0, 38, 0, 1, 255,
+                        objResponse.WriteBytes(0, 0, 26, 0, 6, 1, 0, 32, 0, 1, 2, 0, 33, 0, 1, 3, 0, 34, 0, 4, 4, 0, 38, 0, 1, 255,
                             11, 0, 8, 52, 0, 0, 2, 0, 0, 0, 0, 0, 0)
-                    Case 16 : Login()
-                    Case 1 : Exec(Encoding.Unicode.GetString(d, p, d.Length - p), New List(Of NpgsqlParameter), False)
-                    Case 3 : Rpc()
-                    Case 14 : Tm()
-                    Case 6 : Done(&HFD, &H20, 0, 0)
-                    Case Else : Err("unsupported TDS message type " & t) : Done(&HFD, 2, 0, 0)
+                    Case 16 : ProcessLogin() ' LOGIN7
+                    Case 1 : ExecuteSql(Encoding.Unicode.GetString(bytRequest, intPos, bytRequest.Length - intPos), New List(Of NpgsqlParameter), False) ' SQL batch
+                    Case 3 : ProcessRpc()
+                    Case 14 : ProcessTransactionRequest()
+                    Case 6 : WriteDone(&HFD, &H20, 0, 0) ' attention: DONE with the attention flag
+                    Case Else : WriteError("unsupported TDS message type " & intType) : WriteDone(&HFD, 2, 0, 0)
                 End Select
-                Send()
+                SendResponse()
             Loop
         Catch ex As Exception
             Console.Error.WriteLine(ex.Message)
         Finally
-            pg?.Dispose() : cl.Close()
+            objPgConn?.Dispose() : objClient.Close()
         End Try
     End Sub
 
-    Sub Send()
-        Dim a = o.ToArray(), n = Math.Max(psize, 512) - 8, i = 0, last As Boolean
+    ' the response as packets of type 4 (tabular result), the last one flagged end of message
+    Sub SendResponse()
+        Dim bytData = objResponse.ToArray(), intMaxLength = Math.Max(intPacketSize, 512) - 8, intOffset = 0, bolLast As Boolean
         Do
-            Dim l = Math.Min(n, a.Length - i)
-            last = i + l >= a.Length : pid = (pid + 1) And 255
-            ns.Write(New Byte() {4, If(last, 1, 0), (l + 8) >> 8, (l + 8) And 255, 0, 0, pid, 0}, 0, 8)
-            ns.Write(a, i, l) : i += l
-        Loop Until last
+            Dim intLength = Math.Min(intMaxLength, bytData.Length - intOffset)
+            bolLast = intOffset + intLength >= bytData.Length : intPacketId = (intPacketId + 1) And 255
+            objStream.Write(New Byte() {4, If(bolLast, 1, 0), (intLength + 8) >> 8, (intLength + 8) And 255, 0, 0, intPacketId, 0}, 0, 8)
+            objStream.Write(bytData, intOffset, intLength) : intOffset += intLength
+        Loop Until bolLast
     End Sub
 
-    Sub Tok(t As Byte, x As Buf)
-        o.B(t).U2(x.Length).B(x.ToArray())
+    ' a token with a 2-byte length before its body
+    Sub WriteToken(ByVal parToken As Byte, ByVal parBody As PacketWriter)
+        objResponse.WriteBytes(parToken).WriteUInt16(parBody.Length).WriteBytes(parBody.ToArray())
     End Sub
 
-    Sub Done(t As Byte, st As Integer, cmd As Integer, n As Long)
-        o.B(t).U2(st).U2(cmd).I8(n)
+    ' DONE (&HFD), DONEPROC (&HFE) or DONEINPROC (&HFF); status 1 more, 2 error, &H10 count valid, &H20 attention
+    Sub WriteDone(ByVal parToken As Byte, ByVal parStatus As Integer, ByVal parCommand As Integer, ByVal parRowCount As Long)
+        objResponse.WriteBytes(parToken).WriteUInt16(parStatus).WriteUInt16(parCommand).WriteInt64(parRowCount)
     End Sub
 
-    Sub Err(m As String)
-        If m.Length > 4000 Then m = m.Substring(0, 4000)
-        Tok(&HAA, New Buf().I4(50000).B(1, 16).U2(m.Length).S(m).BV("").BV("").I4(1))
+    ' ERROR token (&HAA): number 50000, state 1, class 16, message, empty server and procedure names, line 1
+    Sub WriteError(ByVal parMessage As String)
+        If parMessage.Length > 4000 Then parMessage = parMessage.Substring(0, 4000)
+        WriteToken(&HAA, New PacketWriter().WriteInt32(50000).WriteBytes(1, 16).WriteUInt16(parMessage.Length).WriteUnicode(parMessage).WriteBVarChar("").WriteBVarChar("").WriteInt32(1))
     End Sub
 
-    Sub Login()
-        psize = BitConverter.ToInt32(d, 8)
+    ''' <summary>LOGIN7: opens the PostgreSQL connection, answers LOGINACK and the database, collation and packet size changes.</summary>
+    Sub ProcessLogin()
+        intPacketSize = BitConverter.ToInt32(bytRequest, 8)
         Try
-            pg = New NpgsqlConnection(Program.PgConn) : pg.Open()
+            objPgConn = New NpgsqlConnection(Program.PgConnectionString) : objPgConn.Open()
         Catch ex As Exception
-            Err(ex.Message) : Done(&HFD, 2, 0, 0) : Return
+            WriteError(ex.Message) : WriteDone(&HFD, 2, 0, 0) : Return
         End Try
-        Tok(&HAD, New Buf().B(1, &H74, 0, 0, 4).BV("Microsoft SQL Server").B(11, 0, 8, 52))
-        Tok(&HE3, New Buf().B(1).BV(Program.DbName).BV("master"))
-        Tok(&HE3, New Buf().B(7, 5).B(Coll).B(0))
-        Tok(&HE3, New Buf().B(4).BV(psize.ToString()).BV("4096"))
-        Done(&HFD, 0, 0, 0)
+        ' LOGINACK (&HAD): SQL interface, TDS 7.4, program name, version 11.0.2100; ENVCHANGE (&HE3): 1 database, 7 collation, 4 packet size
+        WriteToken(&HAD, New PacketWriter().WriteBytes(1, &H74, 0, 0, 4).WriteBVarChar("Microsoft SQL Server").WriteBytes(11, 0, 8, 52))
+        WriteToken(&HE3, New PacketWriter().WriteBytes(1).WriteBVarChar(Program.DatabaseName).WriteBVarChar("master"))
+        WriteToken(&HE3, New PacketWriter().WriteBytes(7, 5).WriteBytes(Collation).WriteBytes(0))
+        WriteToken(&HE3, New PacketWriter().WriteBytes(4).WriteBVarChar(intPacketSize.ToString()).WriteBVarChar("4096"))
+        WriteDone(&HFD, 0, 0, 0)
     End Sub
 
     ' transaction manager request: 5 begin, 7 commit, 8 rollback (flag 1: begin a new one after)
-    Sub Tm()
-        Dim rq = BitConverter.ToUInt16(d, p)
+    Sub ProcessTransactionRequest()
+        Dim intRequest = BitConverter.ToUInt16(bytRequest, intPos)
         Try
-            If rq = 5 Then
-                Begin()
-            ElseIf rq = 7 OrElse rq = 8 Then
-                p += 3 + d(p + 2) * 2
-                If rq = 7 Then tx.Commit() Else tx.Rollback()
-                tx.Dispose() : tx = Nothing
-                Tok(&HE3, New Buf().B(If(rq = 7, 9, 10), 0, 8).I8(txn))
-                If p < d.Length AndAlso (d(p) And 1) <> 0 Then Begin()
+            If intRequest = 5 Then
+                BeginTransaction()
+            ElseIf intRequest = 7 OrElse intRequest = 8 Then
+                intPos += 3 + bytRequest(intPos + 2) * 2 ' request type, then the transaction name as B_VARCHAR
+                If intRequest = 7 Then objTransaction.Commit() Else objTransaction.Rollback()
+                objTransaction.Dispose() : objTransaction = Nothing
+                ' ENVCHANGE 9 commit / 10 rollback: no new value, the old transaction descriptor (8 bytes)
+                WriteToken(&HE3, New PacketWriter().WriteBytes(If(intRequest = 7, 9, 10), 0, 8).WriteInt64(lngTransactionId))
+                If intPos < bytRequest.Length AndAlso (bytRequest(intPos) And 1) <> 0 Then BeginTransaction()
             End If
-            Done(&HFD, 0, 0, 0)
+            WriteDone(&HFD, 0, 0, 0)
         Catch ex As Exception
-            Err(ex.Message) : Done(&HFD, 2, 0, 0)
+            WriteError(ex.Message) : WriteDone(&HFD, 2, 0, 0)
         End Try
     End Sub
 
-    Sub Begin()
-        tx = pg.BeginTransaction() : txn += 1
-        Tok(&HE3, New Buf().B(8, 8).I8(txn).B(0))
+    ' ENVCHANGE 8 begin transaction: the new descriptor (8 bytes), no old value
+    Sub BeginTransaction()
+        objTransaction = objPgConn.BeginTransaction() : lngTransactionId += 1
+        WriteToken(&HE3, New PacketWriter().WriteBytes(8, 8).WriteInt64(lngTransactionId).WriteBytes(0))
     End Sub
 
-    Function Str(n As Integer, Optional e As Encoding = Nothing) As String
-        p += n
-        Return If(e, Encoding.Unicode).GetString(d, p - n, n)
+    Function ReadString(ByVal parByteCount As Integer, Optional ByVal parEncoding As Encoding = Nothing) As String
+        intPos += parByteCount
+        Return If(parEncoding, Encoding.Unicode).GetString(bytRequest, intPos - parByteCount, parByteCount)
     End Function
 
-    Sub Rpc()
-        Dim nl As Integer = BitConverter.ToUInt16(d, p), name As String = Nothing, id = 0, ps As New List(Of NpgsqlParameter)
-        p += 2
-        If nl = &HFFFF Then id = BitConverter.ToUInt16(d, p) : p += 2 Else name = Str(nl * 2)
-        p += 2 ' option flags
+    ''' <summary>RPC: sp_executesql (procedure id 10) or a stored procedure by name, with its parameters.</summary>
+    Sub ProcessRpc()
+        Dim intNameLength As Integer = BitConverter.ToUInt16(bytRequest, intPos), strProcName As String = Nothing, intProcId = 0, colParams As New List(Of NpgsqlParameter)
+        intPos += 2
+        If intNameLength = &HFFFF Then intProcId = BitConverter.ToUInt16(bytRequest, intPos) : intPos += 2 Else strProcName = ReadString(intNameLength * 2)
+        intPos += 2 ' option flags
         Try
-            While p < d.Length AndAlso d(p) < &H80 ' &H80/&HFF would start another RPC of a batch
-                p += 1
-                Dim pn = Str(d(p - 1) * 2).TrimStart("@"c)
-                p += 1 ' status flags
-                Dim x = Value()
-                x.ParameterName = pn : ps.Add(x)
+            While intPos < bytRequest.Length AndAlso bytRequest(intPos) < &H80 ' &H80/&HFF would start another RPC of a batch
+                intPos += 1
+                Dim strParamName = ReadString(bytRequest(intPos - 1) * 2).TrimStart("@"c)
+                intPos += 1 ' status flags
+                Dim objParam = ReadParameterValue()
+                objParam.ParameterName = strParamName : colParams.Add(objParam)
             End While
         Catch ex As Exception
-            Err(ex.Message) : Done(&HFE, 2, 0, 0) : Return
+            WriteError(ex.Message) : WriteDone(&HFE, 2, 0, 0) : Return
         End Try
-        If name Is Nothing AndAlso id = 10 Then ' sp_executesql @stmt, @params, named parameters
-            Exec(CStr(ps(0).Value), ps.Skip(2).ToList(), True)
-        ElseIf name IsNot Nothing Then ' stored procedure (a PostgreSQL function returning its row count)
-            Exec("SELECT " & TSql.Translate(name)(0) & "(" & String.Join(", ", ps.Select(Function(x) x.ParameterName & " => @" & x.ParameterName)) & ")", ps, True, True)
+        If strProcName Is Nothing AndAlso intProcId = 10 Then ' sp_executesql @stmt, @params, named parameters
+            ExecuteSql(CStr(colParams(0).Value), colParams.Skip(2).ToList(), True)
+        ElseIf strProcName IsNot Nothing Then ' stored procedure (a PostgreSQL function returning its row count)
+            ExecuteSql("SELECT " & TSql.TranslateBatch(strProcName)(0) & "(" & String.Join(", ", colParams.Select(Function(objItem) objItem.ParameterName & " => @" & objItem.ParameterName)) & ")", colParams, True, True)
         Else
-            Err("unsupported RPC procedure id " & id) : Done(&HFE, 2, 0, 0)
+            WriteError("unsupported RPC procedure id " & intProcId) : WriteDone(&HFE, 2, 0, 0)
         End If
     End Sub
 
-    Function LE(n As Integer) As Long
-        Dim v As Long = 0
-        For i = n - 1 To 0 Step -1 : v = (v << 8) Or d(p + i) : Next
-        Return v
+    ' a little-endian number of parByteCount bytes at intPos (intPos unchanged)
+    Function ReadLittleEndian(ByVal parByteCount As Integer) As Long
+        Dim lngValue As Long = 0
+        For intIndex = parByteCount - 1 To 0 Step -1 : lngValue = (lngValue << 8) Or bytRequest(intPos + intIndex) : Next
+        Return lngValue
     End Function
 
-    ' one RPC parameter: TYPE_INFO then value
-    Function Value() As NpgsqlParameter
-        Dim t = d(p), ml = d(p + 1), l = 0, k = NpgsqlDbType.Unknown, v As Object = DBNull.Value
-        p += 1
-        Select Case t
+    ''' <summary>One RPC parameter: TYPE_INFO then value.</summary>
+    Function ReadParameterValue() As NpgsqlParameter
+        Dim bytType = bytRequest(intPos), bytMaxLength = bytRequest(intPos + 1), intLength = 0, enmDbType = NpgsqlDbType.Unknown, objValue As Object = DBNull.Value
+        intPos += 1
+        Select Case bytType
             Case &H26, &H68, &H6D, &H6E, &H6F ' INTN BITN FLTN MONEYN DATETIMN
-                l = d(p + 1) : p += 2
-                Select Case t
-                    Case &H26 : k = If(ml = 8, NpgsqlDbType.Bigint, If(ml = 4, NpgsqlDbType.Integer, NpgsqlDbType.Smallint))
-                    Case &H68 : k = NpgsqlDbType.Boolean
-                    Case &H6D : k = If(ml = 4, NpgsqlDbType.Real, NpgsqlDbType.Double)
-                    Case &H6E : k = NpgsqlDbType.Numeric
-                    Case Else : k = NpgsqlDbType.Timestamp
+                intLength = bytRequest(intPos + 1) : intPos += 2
+                Select Case bytType
+                    Case &H26 : enmDbType = If(bytMaxLength = 8, NpgsqlDbType.Bigint, If(bytMaxLength = 4, NpgsqlDbType.Integer, NpgsqlDbType.Smallint))
+                    Case &H68 : enmDbType = NpgsqlDbType.Boolean
+                    Case &H6D : enmDbType = If(bytMaxLength = 4, NpgsqlDbType.Real, NpgsqlDbType.Double)
+                    Case &H6E : enmDbType = NpgsqlDbType.Numeric
+                    Case Else : enmDbType = NpgsqlDbType.Timestamp
                 End Select
-                If l > 0 Then
-                    Select Case t
-                        Case &H26 : v = If(l = 1, CShort(d(p)), If(l = 2, BitConverter.ToInt16(d, p), If(l = 4, CObj(BitConverter.ToInt32(d, p)), BitConverter.ToInt64(d, p))))
-                        Case &H68 : v = d(p) <> 0
-                        Case &H6D : v = If(l = 4, CObj(BitConverter.ToSingle(d, p)), BitConverter.ToDouble(d, p))
-                        Case &H6E : v = If(l = 4, BitConverter.ToInt32(d, p), (CLng(BitConverter.ToInt32(d, p)) << 32) Or BitConverter.ToUInt32(d, p + 4)) / 10000D
-                        Case Else : v = If(l = 4, #1/1/1900#.AddDays(BitConverter.ToUInt16(d, p)).AddMinutes(BitConverter.ToUInt16(d, p + 2)),
-                                #1/1/1900#.AddDays(BitConverter.ToInt32(d, p)).AddTicks(BitConverter.ToUInt32(d, p + 4) * 100000L \ 3))
+                If intLength > 0 Then
+                    Select Case bytType
+                        Case &H26 : objValue = If(intLength = 1, CShort(bytRequest(intPos)), If(intLength = 2, BitConverter.ToInt16(bytRequest, intPos),
+                                If(intLength = 4, CObj(BitConverter.ToInt32(bytRequest, intPos)), BitConverter.ToInt64(bytRequest, intPos))))
+                        Case &H68 : objValue = bytRequest(intPos) <> 0
+                        Case &H6D : objValue = If(intLength = 4, CObj(BitConverter.ToSingle(bytRequest, intPos)), BitConverter.ToDouble(bytRequest, intPos))
+                        Case &H6E : objValue = If(intLength = 4, BitConverter.ToInt32(bytRequest, intPos), (CLng(BitConverter.ToInt32(bytRequest, intPos)) << 32) Or BitConverter.ToUInt32(bytRequest, intPos + 4)) / 10000D
+                        Case Else : objValue = If(intLength = 4, #1/1/1900#.AddDays(BitConverter.ToUInt16(bytRequest, intPos)).AddMinutes(BitConverter.ToUInt16(bytRequest, intPos + 2)),
+                                #1/1/1900#.AddDays(BitConverter.ToInt32(bytRequest, intPos)).AddTicks(BitConverter.ToUInt32(bytRequest, intPos + 4) * 100000L \ 3))
                     End Select
                 End If
             Case &H6A, &H6C ' DECIMALN NUMERICN: len, precision, scale
-                Dim sc = d(p + 2) : l = d(p + 3) : p += 4 : k = NpgsqlDbType.Numeric
-                If l > 0 Then
-                    Dim m(15) As Byte
-                    Array.Copy(d, p + 1, m, 0, l - 1)
-                    v = New Decimal(BitConverter.ToInt32(m, 0), BitConverter.ToInt32(m, 4), BitConverter.ToInt32(m, 8), d(p) = 0, sc)
+                Dim bytScale = bytRequest(intPos + 2) : intLength = bytRequest(intPos + 3) : intPos += 4 : enmDbType = NpgsqlDbType.Numeric
+                If intLength > 0 Then
+                    ' a sign byte (0 negative), then the magnitude, little-endian
+                    Dim bytMagnitude(15) As Byte
+                    Array.Copy(bytRequest, intPos + 1, bytMagnitude, 0, intLength - 1)
+                    objValue = New Decimal(BitConverter.ToInt32(bytMagnitude, 0), BitConverter.ToInt32(bytMagnitude, 4), BitConverter.ToInt32(bytMagnitude, 8), bytRequest(intPos) = 0, bytScale)
                 End If
             Case &H28, &H2A ' DATEN, DATETIME2N(scale)
-                Dim sc = If(t = &H2A, d(p), 0)
-                If t = &H2A Then p += 1
-                l = d(p) : p += 1 : k = NpgsqlDbType.Timestamp
-                If l > 0 Then
-                    Dim tm = LE(l - 3) * CLng(10 ^ (7 - sc))
-                    p += l - 3 : v = New DateTime(LE(3) * TimeSpan.TicksPerDay + If(t = &H2A, tm, 0)) : p -= l - 3
+                Dim intScale = If(bytType = &H2A, bytRequest(intPos), 0)
+                If bytType = &H2A Then intPos += 1
+                intLength = bytRequest(intPos) : intPos += 1 : enmDbType = NpgsqlDbType.Timestamp
+                If intLength > 0 Then
+                    ' the time of day in 10^-scale seconds, then the days since 0001-01-01 in 3 bytes
+                    Dim lngTimeTicks = ReadLittleEndian(intLength - 3) * CLng(10 ^ (7 - intScale))
+                    intPos += intLength - 3 : objValue = New DateTime(ReadLittleEndian(3) * TimeSpan.TicksPerDay + If(bytType = &H2A, lngTimeTicks, 0)) : intPos -= intLength - 3
                 End If
             Case &HA7, &HAF, &HE7, &HEF, &H23, &H63 ' varchar, char, nvarchar, nchar, text, ntext
-                Dim e = If(t = &HA7 OrElse t = &HAF OrElse t = &H23, Big5, Encoding.Unicode)
-                If t < &H70 Then ' text/ntext: 4-byte lengths
-                    p += 9 : Dim n = BitConverter.ToInt32(d, p) : p += 4
-                    If n >= 0 Then v = Str(n, e)
-                ElseIf BitConverter.ToUInt16(d, p) = &HFFFF Then ' PLP (max)
-                    p += 7
-                    Dim tl = BitConverter.ToInt64(d, p), m As New MemoryStream
-                    p += 8
-                    If tl <> -1 Then
+                Dim objEncoding = If(bytType = &HA7 OrElse bytType = &HAF OrElse bytType = &H23, Big5, Encoding.Unicode)
+                If bytType < &H70 Then ' text/ntext: 4-byte lengths
+                    intPos += 9 : Dim intByteCount = BitConverter.ToInt32(bytRequest, intPos) : intPos += 4
+                    If intByteCount >= 0 Then objValue = ReadString(intByteCount, objEncoding)
+                ElseIf BitConverter.ToUInt16(bytRequest, intPos) = &HFFFF Then ' PLP (max)
+                    intPos += 7
+                    Dim lngTotalLength = BitConverter.ToInt64(bytRequest, intPos), objChunks As New MemoryStream
+                    intPos += 8
+                    If lngTotalLength <> -1 Then
                         Do
-                            Dim c = BitConverter.ToInt32(d, p) : p += 4
-                            If c = 0 Then Exit Do
-                            m.Write(d, p, c) : p += c
+                            Dim intChunkLength = BitConverter.ToInt32(bytRequest, intPos) : intPos += 4
+                            If intChunkLength = 0 Then Exit Do
+                            objChunks.Write(bytRequest, intPos, intChunkLength) : intPos += intChunkLength
                         Loop
-                        v = e.GetString(m.ToArray())
+                        objValue = objEncoding.GetString(objChunks.ToArray())
                     End If
                 Else
-                    p += 7 : Dim n = BitConverter.ToUInt16(d, p) : p += 2
-                    If n <> &HFFFF Then v = Str(n, e)
+                    intPos += 7 : Dim intByteCount = BitConverter.ToUInt16(bytRequest, intPos) : intPos += 2
+                    If intByteCount <> &HFFFF Then objValue = ReadString(intByteCount, objEncoding)
                 End If
             Case Else
-                Throw New NotSupportedException("unsupported parameter type 0x" & t.ToString("X2"))
+                Throw New NotSupportedException("unsupported parameter type 0x" & bytType.ToString("X2"))
         End Select
-        p += l
-        Return New NpgsqlParameter With {.NpgsqlDbType = k, .Value = v}
+        intPos += intLength
+        Return New NpgsqlParameter With {.NpgsqlDbType = enmDbType, .Value = objValue}
     End Function
 
-    ' runs a T-SQL batch (or, for a procedure call, one PostgreSQL statement returning a row count)
-    Sub Exec(sql As String, ps As List(Of NpgsqlParameter), rpc As Boolean, Optional proc As Boolean = False)
-        Dim dn As Byte = If(rpc, &HFF, &HFD), mark = o.Length
+    ''' <summary>Runs a T-SQL batch (or, for a procedure call, one PostgreSQL statement returning a row count).</summary>
+    Sub ExecuteSql(ByVal parSql As String, ByVal parParams As List(Of NpgsqlParameter), ByVal parIsRpc As Boolean, Optional ByVal parIsProcedure As Boolean = False)
+        Dim bytDoneToken As Byte = If(parIsRpc, &HFF, &HFD), lngMark = objResponse.Length
         Try
-            Dim sts = If(proc, New List(Of String) From {sql}, TSql.Translate(sql))
-            For i = 0 To sts.Count - 1
-                Dim more = If(rpc OrElse i < sts.Count - 1, 1, 0)
-                mark = o.Length
-                Using c As New NpgsqlCommand(sts(i), pg, tx)
-                    For Each x In ps : c.Parameters.Add(x.Clone()) : Next
-                    Using r = c.ExecuteReader()
-                        If proc Then
-                            r.Read() : Done(dn, more Or &H10, 0, If(r.IsDBNull(0), 0, CLng(r(0))))
-                        ElseIf r.FieldCount = 0 Then
-                            Done(dn, more Or If(r.RecordsAffected >= 0, &H10, 0), 0, Math.Max(r.RecordsAffected, 0))
+            Dim colStatements = If(parIsProcedure, New List(Of String) From {parSql}, TSql.TranslateBatch(parSql))
+            For intIndex = 0 To colStatements.Count - 1
+                Dim intMore = If(parIsRpc OrElse intIndex < colStatements.Count - 1, 1, 0)
+                lngMark = objResponse.Length
+                Using objCmd As New NpgsqlCommand(colStatements(intIndex), objPgConn, objTransaction)
+                    For Each objParam In parParams : objCmd.Parameters.Add(objParam.Clone()) : Next
+                    Using objReader = objCmd.ExecuteReader()
+                        If parIsProcedure Then
+                            objReader.Read() : WriteDone(bytDoneToken, intMore Or &H10, 0, If(objReader.IsDBNull(0), 0, CLng(objReader(0))))
+                        ElseIf objReader.FieldCount = 0 Then
+                            WriteDone(bytDoneToken, intMore Or If(objReader.RecordsAffected >= 0, &H10, 0), 0, Math.Max(objReader.RecordsAffected, 0))
                         Else
-                            Done(dn, more Or &H10, &HC1, Results(r))
+                            WriteDone(bytDoneToken, intMore Or &H10, &HC1, WriteResults(objReader)) ' command &HC1: SELECT
                         End If
                     End Using
                 End Using
             Next
-            If rpc Then
-                o.B(&H79).I4(0) : Done(&HFE, 0, 0, 0)
-            ElseIf sts.Count = 0 Then
-                Done(&HFD, 0, 0, 0)
+            If parIsRpc Then
+                objResponse.WriteBytes(&H79).WriteInt32(0) : WriteDone(&HFE, 0, 0, 0) ' RETURNSTATUS 0, DONEPROC
+            ElseIf colStatements.Count = 0 Then
+                WriteDone(&HFD, 0, 0, 0)
             End If
         Catch ex As Exception
-            Dim pe = TryCast(ex, PostgresException)
-            o.SetLength(mark) ' drop a half-written result
-            Err(If(pe IsNot Nothing, pe.MessageText, ex.Message)) : Done(If(rpc, &HFE, &HFD), 2, 0, 0)
+            Dim objPgError = TryCast(ex, PostgresException)
+            objResponse.SetLength(lngMark) ' drop a half-written result
+            WriteError(If(objPgError IsNot Nothing, objPgError.MessageText, ex.Message)) : WriteDone(If(parIsRpc, &HFE, &HFD), 2, 0, 0)
         End Try
     End Sub
 
-    ' COLMETADATA and ROWs; kinds: 1 int, 2 bit, 3 float, 4 decimal, 5 datetime, 6 nvarchar, 7 nvarchar(max)
-    Function Results(r As NpgsqlDataReader) As Integer
-        Dim fc = r.FieldCount, rows As New List(Of Object()), k(fc - 1) As Integer, sz(fc - 1) As Integer
-        While r.Read()
-            Dim rw(fc - 1) As Object
-            r.GetValues(rw) : rows.Add(rw)
+    ''' <summary>COLMETADATA and ROWs; kinds: 1 int, 2 bit, 3 float, 4 decimal, 5 datetime, 6 nvarchar, 7 nvarchar(max).</summary>
+    Function WriteResults(ByVal parReader As NpgsqlDataReader) As Integer
+        Dim intFieldCount = parReader.FieldCount, colRows As New List(Of Object()), intKinds(intFieldCount - 1) As Integer, intSizes(intFieldCount - 1) As Integer
+        While parReader.Read()
+            Dim objRow(intFieldCount - 1) As Object
+            parReader.GetValues(objRow) : colRows.Add(objRow)
         End While
-        o.B(&H81).U2(fc)
-        For i = 0 To fc - 1
-            o.I4(0).U2(1)
-            Dim ft = r.GetFieldType(i), c = i
-            Select Case Type.GetTypeCode(ft)
+        objResponse.WriteBytes(&H81).WriteUInt16(intFieldCount) ' COLMETADATA and the column count
+        For intColumn = 0 To intFieldCount - 1
+            objResponse.WriteInt32(0).WriteUInt16(1) ' user type 0, flags: nullable
+            Dim objFieldType = parReader.GetFieldType(intColumn), intColumnCopy = intColumn
+            Select Case Type.GetTypeCode(objFieldType)
                 Case TypeCode.Int16, TypeCode.Int32, TypeCode.Int64
-                    k(i) = 1 : sz(i) = Runtime.InteropServices.Marshal.SizeOf(ft) : o.B(&H26, sz(i))
-                Case TypeCode.Boolean : k(i) = 2 : o.B(&H68, 1)
+                    intKinds(intColumn) = 1 : intSizes(intColumn) = Runtime.InteropServices.Marshal.SizeOf(objFieldType) : objResponse.WriteBytes(&H26, intSizes(intColumn)) ' INTN
+                Case TypeCode.Boolean : intKinds(intColumn) = 2 : objResponse.WriteBytes(&H68, 1) ' BITN
                 Case TypeCode.Single, TypeCode.Double
-                    k(i) = 3 : sz(i) = If(ft Is GetType(Single), 4, 8) : o.B(&H6D, sz(i))
+                    intKinds(intColumn) = 3 : intSizes(intColumn) = If(objFieldType Is GetType(Single), 4, 8) : objResponse.WriteBytes(&H6D, intSizes(intColumn)) ' FLTN
                 Case TypeCode.Decimal
-                    k(i) = 4
-                    Dim m = Regex.Match(r.GetDataTypeName(i), "\((\d+),(\d+)\)"), pr = 38
-                    If m.Success Then
-                        pr = Math.Min(CInt(m.Groups(1).Value), 38) : sz(i) = CInt(m.Groups(2).Value)
+                    intKinds(intColumn) = 4 ' intSizes holds the scale
+                    Dim objMatch = Regex.Match(parReader.GetDataTypeName(intColumn), "\((\d+),(\d+)\)"), intPrecision = 38
+                    If objMatch.Success Then
+                        intPrecision = Math.Min(CInt(objMatch.Groups(1).Value), 38) : intSizes(intColumn) = CInt(objMatch.Groups(2).Value)
                     Else
-                        For Each rw In rows
-                            If Not TypeOf rw(i) Is DBNull Then sz(i) = Math.Max(sz(i), (Decimal.GetBits(rw(i))(3) >> 16) And 255)
+                        For Each objRow In colRows
+                            If Not TypeOf objRow(intColumn) Is DBNull Then intSizes(intColumn) = Math.Max(intSizes(intColumn), (Decimal.GetBits(objRow(intColumn))(3) >> 16) And 255)
                         Next
                     End If
-                    o.B(&H6A, 17, pr, sz(i))
-                Case TypeCode.DateTime : k(i) = 5 : o.B(&H6F, 8)
+                    objResponse.WriteBytes(&H6A, 17, intPrecision, intSizes(intColumn)) ' DECIMALN, length 17, precision, scale
+                Case TypeCode.DateTime : intKinds(intColumn) = 5 : objResponse.WriteBytes(&H6F, 8) ' DATETIMN
                 Case Else
-                    k(i) = If(rows.Any(Function(rw) If(rw(c), "").ToString().Length > 4000), 7, 6)
-                    o.B(&HE7).U2(If(k(i) = 7, &HFFFF, 8000)).B(Coll)
+                    intKinds(intColumn) = If(colRows.Any(Function(objRow) If(objRow(intColumnCopy), "").ToString().Length > 4000), 7, 6)
+                    objResponse.WriteBytes(&HE7).WriteUInt16(If(intKinds(intColumn) = 7, &HFFFF, 8000)).WriteBytes(Collation) ' NVARCHAR, max length (&HFFFF: PLP)
             End Select
-            o.BV(TSql.Col(r.GetName(i)))
+            objResponse.WriteBVarChar(TSql.ColumnName(parReader.GetName(intColumn)))
         Next
-        For Each rw In rows
-            o.B(&HD1)
-            For i = 0 To fc - 1
-                Dim x = rw(i)
-                If x Is Nothing OrElse TypeOf x Is DBNull Then
-                    Select Case k(i)
-                        Case 6 : o.U2(&HFFFF)
-                        Case 7 : o.I8(-1)
-                        Case Else : o.B(0)
+        For Each objRow In colRows
+            objResponse.WriteBytes(&HD1) ' ROW
+            For intColumn = 0 To intFieldCount - 1
+                Dim objValue = objRow(intColumn)
+                If objValue Is Nothing OrElse TypeOf objValue Is DBNull Then
+                    Select Case intKinds(intColumn)
+                        Case 6 : objResponse.WriteUInt16(&HFFFF)
+                        Case 7 : objResponse.WriteInt64(-1)
+                        Case Else : objResponse.WriteBytes(0)
                     End Select
                     Continue For
                 End If
-                Select Case k(i)
-                    Case 1 : o.B(sz(i)).Write(BitConverter.GetBytes(CLng(x)), 0, sz(i))
-                    Case 2 : o.B(1, If(CBool(x), 1, 0))
-                    Case 3 : o.B(sz(i)).B(If(sz(i) = 4, BitConverter.GetBytes(CSng(x)), BitConverter.GetBytes(CDbl(x))))
-                    Case 4
-                        Dim mb = BigInteger.Parse(Math.Abs(CDec(x)).ToString("F" & sz(i), CultureInfo.InvariantCulture).Replace(".", "")).ToByteArray(), m(15) As Byte
-                        Array.Copy(mb, m, Math.Min(mb.Length, 16))
-                        o.B(17, If(CDec(x) < 0, 0, 1)).B(m)
-                    Case 5
-                        Dim t = CDate(x)
-                        o.B(8).I4((t.Date - #1/1/1900#).Days).I4(Math.Min(t.TimeOfDay.Ticks * 3 \ 100000, 25919999))
+                Select Case intKinds(intColumn)
+                    Case 1 : objResponse.WriteBytes(intSizes(intColumn)).Write(BitConverter.GetBytes(CLng(objValue)), 0, intSizes(intColumn))
+                    Case 2 : objResponse.WriteBytes(1, If(CBool(objValue), 1, 0))
+                    Case 3 : objResponse.WriteBytes(intSizes(intColumn)).WriteBytes(If(intSizes(intColumn) = 4, BitConverter.GetBytes(CSng(objValue)), BitConverter.GetBytes(CDbl(objValue))))
+                    Case 4 ' length 17, sign (1 positive), 16 bytes of the unscaled value
+                        Dim bytDigits = BigInteger.Parse(Math.Abs(CDec(objValue)).ToString("F" & intSizes(intColumn), CultureInfo.InvariantCulture).Replace(".", "")).ToByteArray(),
+                            bytMagnitude(15) As Byte
+                        Array.Copy(bytDigits, bytMagnitude, Math.Min(bytDigits.Length, 16))
+                        objResponse.WriteBytes(17, If(CDec(objValue) < 0, 0, 1)).WriteBytes(bytMagnitude)
+                    Case 5 ' days since 1900-01-01, then 1/300 seconds
+                        Dim dtmValue = CDate(objValue)
+                        objResponse.WriteBytes(8).WriteInt32((dtmValue.Date - #1/1/1900#).Days).WriteInt32(Math.Min(dtmValue.TimeOfDay.Ticks * 3 \ 100000, 25919999))
                     Case Else
-                        Dim s = x.ToString()
-                        If k(i) = 6 Then
-                            o.U2(s.Length * 2).S(s)
+                        Dim strValue = objValue.ToString()
+                        If intKinds(intColumn) = 6 Then
+                            objResponse.WriteUInt16(strValue.Length * 2).WriteUnicode(strValue)
                         Else ' PLP: total length, one chunk, terminator
-                            o.I8(s.Length * 2)
-                            If s <> "" Then o.I4(s.Length * 2).S(s)
-                            o.I4(0)
+                            objResponse.WriteInt64(strValue.Length * 2)
+                            If strValue <> "" Then objResponse.WriteInt32(strValue.Length * 2).WriteUnicode(strValue)
+                            objResponse.WriteInt32(0)
                         End If
                 End Select
             Next
         Next
-        Return rows.Count
+        Return colRows.Count
     End Function
 End Class
