@@ -101,6 +101,8 @@ Public Class BatchPageTests
         SelectBatch(objBrowser.Open("FrmActPayee.aspx?mod=2"), "P-PASS").PostBack("ctl_AcePassFlag", parFields:=Fields("ctl_AcePassFlag", Nothing))
         Assert.Equal("", objBrowser.Text("ctl_AcePassDate"))
         Assert.False(objBrowser.Document.GetElementById("BtnEdit").HasAttribute("disabled"))
+        objBrowser.Open("FrmActPayee.aspx?mod=2").PostBack("ctl_AcePassFlag", parFields:=Fields("ctl_AcePassFlag", "on", "ctl_AcePassDate", "115/08/15"))
+        Assert.Equal("115/08/15", objBrowser.Text("ctl_AcePassDate"))
     End Sub
 
     <Fact>
