@@ -57,7 +57,8 @@ Public Class actPayeeFun
         Return intMax
     End Function
 
-    Private Shared Function KeyParams(ByVal parAceYear As Integer, ByVal parAceNo As Integer) As ParameterCollection
+    ''' <summary>@parAceYear and @parAceNo, the key of a batch.</summary>
+    Public Shared Function KeyParams(ByVal parAceYear As Integer, ByVal parAceNo As Integer) As ParameterCollection
         Dim colParams As New ParameterCollection
         colParams.Add(GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))
         colParams.Add(GetSqlParameter("@parAceNo", parAceNo, SqlDbType.Int))

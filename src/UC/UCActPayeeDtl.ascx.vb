@@ -100,21 +100,14 @@ Namespace Global.UI.ActPayee.UC
 
         ''' <summary>Stores the Select buffer's rows of the batch as its detail rows.</summary>
         Public Sub SaveData(ByVal parSqlTrans As SqlClient.SqlTransaction)
-            Dim colParams As DBBaseTool.ParameterCollection = KeyParams()
+            Dim colParams As DBBaseTool.ParameterCollection = actPayeeFun.KeyParams(AceYear, AceNo)
             GetDBExec(" Delete From actPayeeDtl Where aceYear=@parAceYear And aceNo=@parAceNo; " &
                       " Insert Into actPayeeDtl (" & actPayeeDtlTemp.DtlColumns & ") Select " & actPayeeDtlTemp.DtlColumns & " From " & TableName & "Select Where aceYear=@parAceYear And aceNo=@parAceNo ", colParams, Nothing, parSqlTrans)
         End Sub
 
         Public Sub DeleteData(ByVal parSqlTrans As SqlClient.SqlTransaction)
-            GetDBExec(" Delete From actPayeeDtl Where aceYear=@parAceYear And aceNo=@parAceNo ", KeyParams(), Nothing, parSqlTrans)
+            GetDBExec(" Delete From actPayeeDtl Where aceYear=@parAceYear And aceNo=@parAceNo ", actPayeeFun.KeyParams(AceYear, AceNo), Nothing, parSqlTrans)
         End Sub
-
-        Private Function KeyParams() As DBBaseTool.ParameterCollection
-            Dim colParams As New DBBaseTool.ParameterCollection
-            colParams.Add(GetSqlParameter("@parAceYear", AceYear, SqlDbType.SmallInt))
-            colParams.Add(GetSqlParameter("@parAceNo", AceNo, SqlDbType.Int))
-            Return colParams
-        End Function
     End Class
 
 End Namespace

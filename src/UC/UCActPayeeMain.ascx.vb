@@ -125,7 +125,7 @@ Namespace Global.UI.ActPayee.UC
 
         ''' <summary>Inserts the batch (PageAction Insert) or updates its fields (Update).</summary>
         Public Sub SaveData(ByVal parSqlTrans As SqlClient.SqlTransaction)
-            Dim colParams As DBBaseTool.ParameterCollection = KeyParams()
+            Dim colParams As DBBaseTool.ParameterCollection = DB.ActPayee.DAT.actPayeeFun.KeyParams(AceYear, AceNo)
             colParams.Add(GetSqlParameter("@parAceWordNum", AceWordNum, SqlDbType.VarChar))
             colParams.Add(GetSqlParameter("@parAceKind", ctl_AceKind.SelectedValue, SqlDbType.VarChar))
             colParams.Add(GetSqlParameter("@parAceSDate", DateOrNothing(ctl_AceSDate.Text), SqlDbType.DateTime))
@@ -143,15 +143,8 @@ Namespace Global.UI.ActPayee.UC
         End Sub
 
         Public Sub DeleteData(ByVal parSqlTrans As SqlClient.SqlTransaction)
-            GetDBExec(" Delete From actPayeeMain Where aceYear=@parAceYear And aceNo=@parAceNo ", KeyParams(), Nothing, parSqlTrans)
+            GetDBExec(" Delete From actPayeeMain Where aceYear=@parAceYear And aceNo=@parAceNo ", DB.ActPayee.DAT.actPayeeFun.KeyParams(AceYear, AceNo), Nothing, parSqlTrans)
         End Sub
-
-        Private Function KeyParams() As DBBaseTool.ParameterCollection
-            Dim colParams As New DBBaseTool.ParameterCollection
-            colParams.Add(GetSqlParameter("@parAceYear", AceYear, SqlDbType.SmallInt))
-            colParams.Add(GetSqlParameter("@parAceNo", AceNo, SqlDbType.Int))
-            Return colParams
-        End Function
 
         ''' <summary>A ROC date "113/01/05" as "2024/01/05", or Nothing (NULL) when empty or invalid.</summary>
         Private Shared Function DateOrNothing(ByVal parRocDate As String) As String
