@@ -48,12 +48,12 @@ Namespace Global.UI.ActPayee.UC
             End Get
         End Property
 
+        ''' <summary>Nothing to do before PreRender, which binds the buffer's rows while adding.</summary>
         Public Sub AddData()
-            BindData()
         End Sub
 
+        ''' <summary>Nothing to do before PreRender, which binds the buffer's rows while editing.</summary>
         Public Sub EditData()
-            BindData()
         End Sub
 
         ''' <summary>Opens the reject ticks; they stay open (DtlPass) until the page closes them.</summary>
@@ -82,11 +82,8 @@ Namespace Global.UI.ActPayee.UC
         End Property
 
         Private Sub BindData()
-            Dim colParams As New DBBaseTool.ParameterCollection
-            colParams.Add(GetSqlParameter("@parAceYear", AceYear, SqlDbType.SmallInt))
-            colParams.Add(GetSqlParameter("@parAceNo", AceNo, SqlDbType.Int))
             Dim strTable As String = If(Editing OrElse DtlPass, TableName & "Select", "actPayeeDtl")
-            gvDtl.DataSource = GetDBTable(" Select * From " & strTable & " Where aceYear=@parAceYear And aceNo=@parAceNo Order By acdNo ", colParams)
+            gvDtl.DataSource = GetDBTable(" Select * From " & strTable & " Where aceYear=@parAceYear And aceNo=@parAceNo Order By acdNo ", actPayeeFun.KeyParams(AceYear, AceNo))
             gvDtl.DataBind()
         End Sub
 
