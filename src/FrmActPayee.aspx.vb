@@ -904,10 +904,12 @@ Partial Public Class FrmActPayee
     End Sub
 
     Protected Sub DDLSortPassFlag_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DDLSortPassFlag.SelectedIndexChanged
+        ClearGrid1Index()
         BindGrid1Data()
     End Sub
 
     Protected Sub DDLSortMonth_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DDLSortMonth.SelectedIndexChanged
+        ClearGrid1Index()
         BindGrid1Data()
     End Sub
     '---------------------------------------------------------------------------------------------

@@ -13,6 +13,9 @@ Partial Public Class FrmActPayeeDtlEdit
 
             .SessionID = Request("SessionID") & ""
             .TableName = Request("tablename") & ""
+            ' The name is pasted into SQL text: as in FrmExcelImport, anything but letters, digits
+            ' and underscores falls back to ZTempActPayeeDtl.
+            If Not System.Text.RegularExpressions.Regex.IsMatch(.TableName, "^\w+$") Then .TableName = "ZTempActPayeeDtl"
 
             ' Any workstatus other than exactly "edit", including none, puts the control in add
             ' mode.

@@ -203,7 +203,7 @@ Public Class FrmExcelImport
         lbFilePath.Text = strSaveToFolder & vNewFileName
 
         ' upload sucessful!  
-        Message.Text = vFileName_NoPath_NoExt & "." & vFileExtension & " 上傳成功<br>"
+        Message.Text = vFileName_NoPath_NoExt & vFileExtension & " 上傳成功<br>"
 
         ' This splits the saved path, not the client path, into the server folder (ending in "\")
         ' and the new GUID-based file name.

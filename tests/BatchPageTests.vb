@@ -22,13 +22,20 @@ Public Class BatchPageTests
         Assert.Equal("批號▼", objSort().TextContent)
         Assert.Equal("L11", GridWordNums(objBrowser)(0))
 
-        objBrowser.PostBack(LinkTarget(objBrowser.Document.QuerySelectorAll("#DataGrid1 a").First(Function(a) a.TextContent = "2")))
+        Dim ToPage2 = Function() objBrowser.PostBack(LinkTarget(objBrowser.Document.QuerySelectorAll("#DataGrid1 a").First(Function(a) a.TextContent = "2")))
+        Dim CurrentPage = Function() objBrowser.Document.QuerySelector("#DataGrid1 td > span").TextContent
+        ToPage2()
         Assert.Equal({"L01"}, GridWordNums(objBrowser))
 
-        objBrowser.PostBack("DDLSortPassFlag", parFields:=Fields("DDLSortPassFlag", "1"))
-        Assert.Equal("0", objBrowser.Text("LBRecordCnt"))
+        ' A filter chosen on page 2 shows the first page.
         objBrowser.PostBack("DDLSortPassFlag", parFields:=Fields("DDLSortPassFlag", "0"))
         Assert.Equal("11", objBrowser.Text("LBRecordCnt"))
+        Assert.Equal("1", CurrentPage())
+        ToPage2()
+        objBrowser.PostBack("DDLSortMonth", parFields:=Fields("DDLSortMonth", "0"))
+        Assert.Equal("1", CurrentPage())
+        objBrowser.PostBack("DDLSortPassFlag", parFields:=Fields("DDLSortPassFlag", "1"))
+        Assert.Equal("0", objBrowser.Text("LBRecordCnt"))
         objBrowser.PostBack("DDLSortMonth", parFields:=Fields("DDLSortMonth", "2"))
         Assert.Equal("0", objBrowser.Text("LBRecordCnt"))
     End Sub
@@ -68,7 +75,11 @@ Public Class BatchPageTests
     Public Sub EditsABatchAndItsDetailsAndCancelKeepsItAsStored()
         Dim objBrowser As Browser = SelectBatch(AddBatch(New Browser(6), "E-EDIT", "115/06/01", "E001=1000"), "E-EDIT")
         objBrowser.Submit(parButton:="BtnEdit")
-        SaveDetail(objBrowser, OpenedUrl(objBrowser, Browser.IdIn(objBrowser.Row(DtlGrid, "E001"), "ctl_EditLink")), "E002", "1500")
+        Assert.True(objBrowser.Document.GetElementById("DDLSortMonth").HasAttribute("disabled"))
+        Dim strEditUrl As String = OpenedUrl(objBrowser, Browser.IdIn(objBrowser.Row(DtlGrid, "E001"), "ctl_EditLink"))
+        ' A table name that is not a plain word is not put into SQL: the window reads the usual buffer.
+        Assert.Equal("E001", objBrowser.Popup("FrmActPayeeDtlEdit.aspx?" & strEditUrl.Replace("tablename=", "tablename=x'--")).Text("UCActPayeeDtlEdit1_ctl_acnEmpCode"))
+        SaveDetail(objBrowser, strEditUrl, "E002", "1500")
         objBrowser.Submit(Fields(MainField & "AceMemo", "改過"), "BtnSave")
         Assert.Equal("改過", objBrowser.Text(MainField & "AceMemo"))
         Assert.Equal("1500", objBrowser.Text(MainField & "AceMoney"))

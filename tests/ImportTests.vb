@@ -27,6 +27,7 @@ Public Class ImportTests
         Upload(objWindow, Choices, "payees.xlsx", Workbook)
         Assert.Equal({"匯入成功，如果不繼續上傳檔案，請關掉本頁面，回到主畫面。"}, objWindow.Alerts())
         Assert.Equal("Sheet1", objWindow.Text("ddl_WorkSheet"))
+        Assert.Equal("payees.xlsx 上傳成功", objWindow.Text("Message"))
 
         objBrowser.Submit(parButton:="btnExcelImport")
         Assert.Equal("4", objBrowser.Text(MainField & "AceDataCnt"))

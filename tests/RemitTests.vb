@@ -39,7 +39,7 @@ Public Class RemitTests
         Assert.Contains("C-OK", Listed(objBrowser, "FrmRemitDataCheck.aspx", Fields("ddlLockFlag", "1")))
         Assert.DoesNotContain("C-NO", Listed(objBrowser, "FrmRemitDataCheck.aspx", Fields("ddlLockFlag", "1")))
 
-        TickAndClick(objBrowser, "FrmRemitDataCheck.aspx?showCancelBtn=1&aceCheckFlag=1", "btnCancelCheck", Nothing, "C-OK")
+        Assert.True(TickAndClick(objBrowser, "FrmRemitDataCheck.aspx?showCancelBtn=1&aceCheckFlag=1", "btnCancelCheck", Nothing, "C-OK").Document.GetElementById("ddlLockFlag").HasAttribute("disabled"))
         Assert.DoesNotContain("C-OK", Listed(objBrowser, "FrmRemitDataCheck.aspx", Fields("ddlLockFlag", "1")))
         Assert.Contains("C-OK", Listed(objBrowser, "FrmRemitDataCheck.aspx", Fields("ddlLockFlag", "0")))
     End Sub
