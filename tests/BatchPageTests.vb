@@ -34,9 +34,9 @@ Public Class BatchPageTests
         ToPage2()
         objBrowser.PostBack("DDLSortMonth", parFields:=Fields("DDLSortMonth", "0"))
         Assert.Equal("1", CurrentPage())
-        objBrowser.PostBack("DDLSortPassFlag", parFields:=Fields("DDLSortPassFlag", "1"))
-        Assert.Equal("0", objBrowser.Text("LBRecordCnt"))
         objBrowser.PostBack("DDLSortMonth", parFields:=Fields("DDLSortMonth", "2"))
+        Assert.Equal("0", objBrowser.Text("LBRecordCnt"))
+        objBrowser.PostBack("DDLSortPassFlag", parFields:=Fields("DDLSortMonth", "1", "DDLSortPassFlag", "1"))
         Assert.Equal("0", objBrowser.Text("LBRecordCnt"))
     End Sub
 

@@ -5,11 +5,7 @@ Imports System.Text
 Module TSql
     ' lower-case name -> the spelling last seen in any SQL text, to name result columns
     Public ReadOnly Spellings As New ConcurrentDictionary(Of String, String)
-    ReadOnly Replacements As New Dictionary(Of String, String) From {
-        {"nvarchar", "varchar"}, {"nchar", "char"}, {"ntext", "text"}, {"datetime", "timestamp"},
-        {"smalldatetime", "timestamp"}, {"money", "numeric(19,4)"}, {"tinyint", "smallint"},
-        {"float", "double precision"}, {"bit", "boolean"}, {"isnull", "COALESCE"},
-        {"clustered", ""}, {"nonclustered", ""}}
+    ReadOnly Replacements As New Dictionary(Of String, String) From {{"nvarchar", "varchar"}, {"datetime", "timestamp"}, {"isnull", "COALESCE"}}
 
     Function ColumnName(ByVal parName As String) As String
         Dim strSpelling As String = Nothing

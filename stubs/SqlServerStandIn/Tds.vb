@@ -195,39 +195,20 @@ Class Session
         End If
     End Sub
 
-    ' a little-endian number of parByteCount bytes at intPos (intPos unchanged)
-    Function ReadLittleEndian(ByVal parByteCount As Integer) As Long
-        Dim lngValue As Long = 0
-        For intIndex = parByteCount - 1 To 0 Step -1 : lngValue = (lngValue << 8) Or bytRequest(intPos + intIndex) : Next
-        Return lngValue
-    End Function
-
-    ''' <summary>One RPC parameter: TYPE_INFO then value.</summary>
+    ''' <summary>One RPC parameter: TYPE_INFO then value; the types that the project's SqlDbType values are sent as.</summary>
     Function ReadParameterValue() As NpgsqlParameter
         Dim bytType = bytRequest(intPos), bytMaxLength = bytRequest(intPos + 1), intLength = 0, enmDbType = NpgsqlDbType.Unknown, objValue As Object = DBNull.Value
         intPos += 1
         Select Case bytType
-            Case &H26, &H68, &H6D, &H6E, &H6F ' INTN BITN FLTN MONEYN DATETIMN
+            Case &H26, &H6F ' INTN (SmallInt, Int) DATETIMN (DateTime)
                 intLength = bytRequest(intPos + 1) : intPos += 2
-                Select Case bytType
-                    Case &H26 : enmDbType = If(bytMaxLength = 8, NpgsqlDbType.Bigint, If(bytMaxLength = 4, NpgsqlDbType.Integer, NpgsqlDbType.Smallint))
-                    Case &H68 : enmDbType = NpgsqlDbType.Boolean
-                    Case &H6D : enmDbType = If(bytMaxLength = 4, NpgsqlDbType.Real, NpgsqlDbType.Double)
-                    Case &H6E : enmDbType = NpgsqlDbType.Numeric
-                    Case Else : enmDbType = NpgsqlDbType.Timestamp
-                End Select
-                If intLength > 0 Then
-                    Select Case bytType
-                        Case &H26 : objValue = If(intLength = 1, CShort(bytRequest(intPos)), If(intLength = 2, BitConverter.ToInt16(bytRequest, intPos),
-                                If(intLength = 4, CObj(BitConverter.ToInt32(bytRequest, intPos)), BitConverter.ToInt64(bytRequest, intPos))))
-                        Case &H68 : objValue = bytRequest(intPos) <> 0
-                        Case &H6D : objValue = If(intLength = 4, CObj(BitConverter.ToSingle(bytRequest, intPos)), BitConverter.ToDouble(bytRequest, intPos))
-                        Case &H6E : objValue = If(intLength = 4, BitConverter.ToInt32(bytRequest, intPos), (CLng(BitConverter.ToInt32(bytRequest, intPos)) << 32) Or BitConverter.ToUInt32(bytRequest, intPos + 4)) / 10000D
-                        Case Else : objValue = If(intLength = 4, #1/1/1900#.AddDays(BitConverter.ToUInt16(bytRequest, intPos)).AddMinutes(BitConverter.ToUInt16(bytRequest, intPos + 2)),
-                                #1/1/1900#.AddDays(BitConverter.ToInt32(bytRequest, intPos)).AddTicks(BitConverter.ToUInt32(bytRequest, intPos + 4) * 100000L \ 3))
-                    End Select
+                enmDbType = If(bytType = &H6F, NpgsqlDbType.Timestamp, If(bytMaxLength = 4, NpgsqlDbType.Integer, NpgsqlDbType.Smallint))
+                If intLength > 0 AndAlso bytType = &H26 Then
+                    objValue = If(intLength = 2, CObj(BitConverter.ToInt16(bytRequest, intPos)), BitConverter.ToInt32(bytRequest, intPos))
+                ElseIf intLength > 0 Then ' days since 1900-01-01, then 1/300 seconds
+                    objValue = #1/1/1900#.AddDays(BitConverter.ToInt32(bytRequest, intPos)).AddTicks(BitConverter.ToUInt32(bytRequest, intPos + 4) * 100000L \ 3)
                 End If
-            Case &H6A, &H6C ' DECIMALN NUMERICN: len, precision, scale
+            Case &H6C ' NUMERICN (Decimal): len, precision, scale
                 Dim bytScale = bytRequest(intPos + 2) : intLength = bytRequest(intPos + 3) : intPos += 4 : enmDbType = NpgsqlDbType.Numeric
                 If intLength > 0 Then
                     ' a sign byte (0 negative), then the magnitude, little-endian
@@ -235,36 +216,9 @@ Class Session
                     Array.Copy(bytRequest, intPos + 1, bytMagnitude, 0, intLength - 1)
                     objValue = New Decimal(BitConverter.ToInt32(bytMagnitude, 0), BitConverter.ToInt32(bytMagnitude, 4), BitConverter.ToInt32(bytMagnitude, 8), bytRequest(intPos) = 0, bytScale)
                 End If
-            Case &H28, &H2A ' DATEN, DATETIME2N(scale)
-                Dim intScale = If(bytType = &H2A, bytRequest(intPos), 0)
-                If bytType = &H2A Then intPos += 1
-                intLength = bytRequest(intPos) : intPos += 1 : enmDbType = NpgsqlDbType.Timestamp
-                If intLength > 0 Then
-                    ' the time of day in 10^-scale seconds, then the days since 0001-01-01 in 3 bytes
-                    Dim lngTimeTicks = ReadLittleEndian(intLength - 3) * CLng(10 ^ (7 - intScale))
-                    intPos += intLength - 3 : objValue = New DateTime(ReadLittleEndian(3) * TimeSpan.TicksPerDay + If(bytType = &H2A, lngTimeTicks, 0)) : intPos -= intLength - 3
-                End If
-            Case &HA7, &HAF, &HE7, &HEF, &H23, &H63 ' varchar, char, nvarchar, nchar, text, ntext
-                Dim objEncoding = If(bytType = &HA7 OrElse bytType = &HAF OrElse bytType = &H23, Big5, Encoding.Unicode)
-                If bytType < &H70 Then ' text/ntext: 4-byte lengths
-                    intPos += 9 : Dim intByteCount = BitConverter.ToInt32(bytRequest, intPos) : intPos += 4
-                    If intByteCount >= 0 Then objValue = ReadString(intByteCount, objEncoding)
-                ElseIf BitConverter.ToUInt16(bytRequest, intPos) = &HFFFF Then ' PLP (max)
-                    intPos += 7
-                    Dim lngTotalLength = BitConverter.ToInt64(bytRequest, intPos), objChunks As New MemoryStream
-                    intPos += 8
-                    If lngTotalLength <> -1 Then
-                        Do
-                            Dim intChunkLength = BitConverter.ToInt32(bytRequest, intPos) : intPos += 4
-                            If intChunkLength = 0 Then Exit Do
-                            objChunks.Write(bytRequest, intPos, intChunkLength) : intPos += intChunkLength
-                        Loop
-                        objValue = objEncoding.GetString(objChunks.ToArray())
-                    End If
-                Else
-                    intPos += 7 : Dim intByteCount = BitConverter.ToUInt16(bytRequest, intPos) : intPos += 2
-                    If intByteCount <> &HFFFF Then objValue = ReadString(intByteCount, objEncoding)
-                End If
+            Case &HA7, &HE7 ' varchar, nvarchar: max length, collation, length
+                intPos += 7 : Dim intByteCount = BitConverter.ToUInt16(bytRequest, intPos) : intPos += 2
+                If intByteCount <> &HFFFF Then objValue = ReadString(intByteCount, If(bytType = &HA7, Big5, Encoding.Unicode))
             Case Else
                 Throw New NotSupportedException("unsupported parameter type 0x" & bytType.ToString("X2"))
         End Select
@@ -305,7 +259,7 @@ Class Session
         End Try
     End Sub
 
-    ''' <summary>COLMETADATA and ROWs; kinds: 1 int, 2 bit, 3 float, 4 decimal, 5 datetime, 6 nvarchar, 7 nvarchar(max).</summary>
+    ''' <summary>COLMETADATA and ROWs; kinds: 1 int, 4 decimal, 5 datetime, 6 nvarchar, 7 nvarchar(max).</summary>
     Function WriteResults(ByVal parReader As NpgsqlDataReader) As Integer
         Dim intFieldCount = parReader.FieldCount, colRows As New List(Of Object()), intKinds(intFieldCount - 1) As Integer, intSizes(intFieldCount - 1) As Integer
         While parReader.Read()
@@ -319,9 +273,6 @@ Class Session
             Select Case Type.GetTypeCode(objFieldType)
                 Case TypeCode.Int16, TypeCode.Int32, TypeCode.Int64
                     intKinds(intColumn) = 1 : intSizes(intColumn) = Runtime.InteropServices.Marshal.SizeOf(objFieldType) : objResponse.WriteBytes(&H26, intSizes(intColumn)) ' INTN
-                Case TypeCode.Boolean : intKinds(intColumn) = 2 : objResponse.WriteBytes(&H68, 1) ' BITN
-                Case TypeCode.Single, TypeCode.Double
-                    intKinds(intColumn) = 3 : intSizes(intColumn) = If(objFieldType Is GetType(Single), 4, 8) : objResponse.WriteBytes(&H6D, intSizes(intColumn)) ' FLTN
                 Case TypeCode.Decimal
                     intKinds(intColumn) = 4 ' intSizes holds the scale
                     Dim objMatch = Regex.Match(parReader.GetDataTypeName(intColumn), "\((\d+),(\d+)\)"), intPrecision = 38
@@ -354,8 +305,6 @@ Class Session
                 End If
                 Select Case intKinds(intColumn)
                     Case 1 : objResponse.WriteBytes(intSizes(intColumn)).Write(BitConverter.GetBytes(CLng(objValue)), 0, intSizes(intColumn))
-                    Case 2 : objResponse.WriteBytes(1, If(CBool(objValue), 1, 0))
-                    Case 3 : objResponse.WriteBytes(intSizes(intColumn)).WriteBytes(If(intSizes(intColumn) = 4, BitConverter.GetBytes(CSng(objValue)), BitConverter.GetBytes(CDbl(objValue))))
                     Case 4 ' length 17, sign (1 positive), 16 bytes of the unscaled value
                         Dim bytDigits = BigInteger.Parse(Math.Abs(CDec(objValue)).ToString("F" & intSizes(intColumn), CultureInfo.InvariantCulture).Replace(".", "")).ToByteArray(),
                             bytMagnitude(15) As Byte
