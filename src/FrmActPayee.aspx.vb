@@ -202,7 +202,14 @@ Partial Public Class FrmActPayee
         End If
 
         '-----ADDSQL-END-------------
-        parWhereTxt += InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(ctl_WhereSql.Value, 0)
+        '--FrmSearch 的查詢欄位(欄位=值&…),值以參數帶入
+        Dim colSearch As Specialized.NameValueCollection = System.Web.HttpUtility.ParseQueryString(ctl_WhereSql.Value)
+        For Each strField As String In {"aceWordNum", "aceMemo"}
+            If colSearch(strField) <> Nothing Then
+                parWhereTxt += " And " & strField & " Like @parSearch" & strField
+                colParameter.Add(DBSQLTool.GetSqlParameter("@parSearch" & strField, "%" & InformationSecurityDefense.Defense_XSS.XSSHtmlEncode(colSearch(strField), 0) & "%", SqlDbType.NVarChar))
+            End If
+        Next
         parWhereTxt += strSQL
 
         If ((parOrderTxt & "") = "") Then parOrderTxt = ctl_OrderSql.Value
@@ -541,6 +548,7 @@ Partial Public Class FrmActPayee
     End Sub
     '---------------------------------------------------------------
     Protected Sub btnDetailPass_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDetailPass.Click
+        If DataGrid1.Items.Count = 0 Then MyWebTools.WebMsgBox.Show("請點選一筆資料。") : Exit Sub '--有資料才做
         ctl_DtlPassFlag.Value = "1"
         BtnAdd.Enabled = False
         BtnEdit.Enabled = False
@@ -792,7 +800,7 @@ Partial Public Class FrmActPayee
                 Dim objSql As DataTable = DBSQLTool.GetDBTable(strSQL, colParameter)  '--搬資料 第二段  '--搜尋完所要的紀錄資訊後開始搬資料(連同滑鼠停留處資訊)
                 If objSql.Rows.Count > 0 Then
                     '-----以下兩行要放最前面，因為改變下面兩DDL時，PAGEINDEXCHANG會自動觸發BindGrid1，若放在下面，會cause INDEX錯誤
-                    DDLSortMonth.SelectedValue = IIf(objSql.Rows(0)("aceEDate") & "" <> "", Val(Format(objSql.Rows(0)("aceEDate"), "MM") & ""), 0)
+                    DDLSortMonth.SelectedValue = IIf(objSql.Rows(0)("aceSDate") & "" <> "", Val(Format(objSql.Rows(0)("aceSDate"), "MM") & ""), 0)
                     DDLSortPassFlag.SelectedValue = Val(objSql.Rows(0)("acePassFlag") & "") '
                     MoveToCurrentData(-1, Trim(TBSearchSql.Text)) '原案號需重載資料 
                 Else

@@ -373,10 +373,10 @@ Public Class FrmExcelImport
                 .AppendLine("   , Z.acnInputSourFlag")
                 .AppendLine("   FROM " & strTableName & " Z")
                 ' With LEFT JOINs, an employee number that has no match is still inserted, with
-                ' null payee and bank fields. A payCode with several basPayBank rows inserts one
-                ' row per bank row.
+                ' null payee and bank fields. A payCode with several basPayBank rows takes only
+                ' the first (lowest account number), so each sheet row gives one detail row.
                 .AppendLine("   LEFT JOIN basPayName PN ON Z.[員工編號]=PN.payCode ")
-                .AppendLine("   LEFT JOIN basPayBank PB ON PB.payCode = Z.[員工編號]")
+                .AppendLine("   LEFT JOIN (Select *, ROW_NUMBER() Over (Partition By payCode Order By paydDepositorNo) As BankNo From basPayBank) PB ON PB.payCode = Z.[員工編號] And PB.BankNo = 1")
                 .AppendLine("   LEFT JOIN codDepartName DN ON PN.dptCode=DN.dptCode")
                 .AppendLine("   LEFT JOIN codBankName AS BN ON BN.bnkBankNo= PB.paydBankNo")
                 .AppendLine("   ; ")
@@ -668,8 +668,8 @@ Public Class FrmExcelImport
         strSQL &= "   WHERE 1 = 1 " & vbCrLf
         strSQL &= "       And acnInputSourFlag ='2' "
         If parAceYear > 0 Then strSQL &= "AND aceYear=@parAceYear" & vbCrLf
-        ' A zero key adds no filter, so zeros widen the update. SelectedAll passes 0, 0, 0, which
-        ' updates every flag-'2' row in the UnSelect table for any aceYear and aceNo.
+        ' A zero key adds no filter, so zeros widen the update. SelectedAll passes the page's year
+        ' and number with acdNo 0, which updates every flag-'2' row of this batch in UnSelect.
         If parAceNo > 0 Then strSQL &= "AND aceNo=@parAceNo" & vbCrLf
         If parAcdNo > 0 Then strSQL &= "AND acdNo=@parAcdNo" & vbCrLf
 
@@ -773,16 +773,16 @@ Public Class FrmExcelImport
     End Function
 
     Protected Sub ReMoveAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ReMoveAll.Click
-        ' Zeros are passed for year, number and detail number.
-        DB.ActPayee.DAT.actPayeeDtlTemp.RemoveData(strDefTableName, 0, 0, 0, Nothing, Nothing)
+        ' Every row of this batch: acdNo 0 adds no filter.
+        DB.ActPayee.DAT.actPayeeDtlTemp.RemoveData(strDefTableName, intDefAceYear, intDefAceNo, 0, Nothing, Nothing)
     End Sub
 
     Protected Sub SelectedAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectedAll.Click
 
-        UpdateGrid1Data(0, 0, 0, Nothing, Nothing)
+        UpdateGrid1Data(intDefAceYear, intDefAceNo, 0, Nothing, Nothing)
         ' The dropdown values are written onto the unselected rows before SelectData runs, so
         ' whatever it copies already carries them.
-        DB.ActPayee.DAT.actPayeeDtlTemp.SelectData(strDefTableName, 0, 0, 0, Nothing, Nothing)
+        DB.ActPayee.DAT.actPayeeDtlTemp.SelectData(strDefTableName, intDefAceYear, intDefAceNo, 0, Nothing, Nothing)
 
     End Sub
 
@@ -836,7 +836,7 @@ Public Class FrmExcelImport
 
     Protected Sub BtnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnSave.Click
 
-        Dim dt As DataTable = DB.ActPayee.DAT.actPayeeDtlTemp.GetSelectDT(strDefTableName, intDefAceYear, 0, 0, Nothing, Nothing, " aceYear, aceNo, acdNo ", Nothing, Nothing, Nothing, Nothing)
+        Dim dt As DataTable = DB.ActPayee.DAT.actPayeeDtlTemp.GetSelectDT(strDefTableName, intDefAceYear, intDefAceNo, 0, Nothing, Nothing, " aceYear, aceNo, acdNo ", Nothing, Nothing, Nothing, Nothing)
         ' The caller reads the chosen rows from the session under the SessionID it passed in the
         ' query string.
         Session(strDefSessionID) = dt

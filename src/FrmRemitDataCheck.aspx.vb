@@ -251,7 +251,7 @@ Partial Class FrmRemitDataCheck
             '---- Rollback Action ----
             '----------------------------
             '1. data   
-            Trans.Rollback()
+            If Trans.Connection IsNot Nothing Then Trans.Rollback() '--已 Commit 的交易不再 Rollback
             MyWebTools.WebMsgBox.Show(ex.Message)
 
         Finally
@@ -318,12 +318,13 @@ Partial Class FrmRemitDataCheck
 
             Trans.Commit()
             MyWebTools.WebMsgBox.Show("作業完成。")
+            BindGridData()
         Catch ex As Exception
             '----------------------------
             '---- Rollback Action ----
             '----------------------------
             '1. data   
-            Trans.Rollback()
+            If Trans.Connection IsNot Nothing Then Trans.Rollback() '--已 Commit 的交易不再 Rollback
             MyWebTools.WebMsgBox.Show(ex.Message)
 
         Finally

@@ -184,7 +184,7 @@ Partial Class FrmRemitDate
 
             End With
         Catch ex As Exception
-            sqlTran.Rollback()
+            If sqlTran.Connection IsNot Nothing Then sqlTran.Rollback() '--已 Commit 的交易不再 Rollback
             MyWebTools.WebMsgBox.Show(ex.Message)
         Finally
             ' Runs after both commit and rollback.

@@ -5,14 +5,15 @@
     <meta charset="utf-8" />
     <title>查詢</title>
     <script type="text/javascript">
-        // Hands the opener's ctl_WhereSql a fragment " And … Like '%…%'" (quotes doubled) and closes.
+        // Hands the opener's ctl_WhereSql the filled fields as "aceWordNum=…&aceMemo=…" (values
+        // URL-encoded) and closes; the opener looks each value up with Like, as a parameter.
         function fnSearch() {
-            var strWhere = '';
+            var colWhere = [];
             [['txtAceWordNum', 'aceWordNum'], ['txtAceMemo', 'aceMemo']].forEach(function (field) {
                 var strValue = document.getElementById(field[0]).value.trim();
-                if (strValue) strWhere += " And " + field[1] + " Like '%" + strValue.replace(/'/g, "''") + "%'";
+                if (strValue) colWhere.push(field[1] + '=' + encodeURIComponent(strValue));
             });
-            opener.document.getElementById('ctl_WhereSql').value = strWhere;
+            opener.document.getElementById('ctl_WhereSql').value = colWhere.join('&');
             window.close();
         }
     </script>

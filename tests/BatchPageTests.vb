@@ -51,10 +51,10 @@ Public Class BatchPageTests
     End Sub
 
     <Fact>
-    Public Sub SearchesWithTheWhereFragmentOfFrmSearch()
+    Public Sub SearchesWithTheFieldsOfFrmSearch()
         Dim objBrowser As Browser = AddBatch(New Browser(5), "Q-1", "115/05/02")
         AddBatch(objBrowser, "W-1", "115/05/03")
-        objBrowser.Submit(Fields("ctl_WhereSql", " And aceWordNum Like '%Q-%'"), "BtnSearch")
+        objBrowser.Submit(Fields("ctl_WhereSql", "aceWordNum=Q-"), "BtnSearch")
         Assert.Equal({"Q-1"}, GridWordNums(objBrowser))
         Assert.Equal("Q-1", objBrowser.Text(MainField & "AceWordNum"))
     End Sub
@@ -130,5 +130,9 @@ Public Class BatchPageTests
         FillBatch(objBrowser, "R-NEXT", "115/09/02", "E001=300")
         Assert.Contains("R-NEXT", GridWordNums(objBrowser))
         Assert.Equal("300", objBrowser.Text(MainField & "AceMoney"))
+
+        ' With no batch listed (a month without batches) there is none to reject.
+        objBrowser.Open("FrmActPayee.aspx?mod=2").PostBack("DDLSortMonth", parFields:=Fields("DDLSortMonth", "2"))
+        Assert.Equal({"請點選一筆資料。"}, objBrowser.Submit(parButton:="btnDetailPass").Alerts())
     End Sub
 End Class

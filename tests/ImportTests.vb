@@ -29,6 +29,7 @@ Public Class ImportTests
         Assert.Equal("Sheet1", objWindow.Text("ddl_WorkSheet"))
         Assert.Equal("payees.xlsx 上傳成功", objWindow.Text("Message"))
 
+        ' E002 has two bank accounts: the sheet's row still gives one detail row.
         objBrowser.Submit(parButton:="btnExcelImport")
         Assert.Equal("4", objBrowser.Text(MainField & "AceDataCnt"))
         Assert.Equal("3600", objBrowser.Text(MainField & "AceMoney"))
@@ -39,7 +40,10 @@ Public Class ImportTests
 
     <Fact>
     Public Sub SavesTheSelectedRowsForTheBatchAndCloses()
+        Dim objOther As Browser = AddBatch(New Browser(11), "X-OTHER", "115/11/03", "E001=100")
         Dim objBrowser As Browser = New Browser(11).Open("FrmActPayee.aspx").Submit(parButton:="BtnAdd")
+        ' Meanwhile another user edits a batch of the year: its row in the buffer is not this batch's.
+        SelectBatch(objOther, "X-OTHER").Submit(parButton:="BtnEdit")
         Dim objWindow As Browser = Upload(OpenImport(objBrowser), Choices, "payees.xlsx", Workbook).Submit(parButton:="BtnSave")
         Assert.Contains("window.close()", objWindow.Document.DocumentElement.OuterHtml)
         objBrowser.Submit(parButton:="btnExcelImport")
@@ -64,8 +68,10 @@ Public Class ImportTests
 
     <Fact>
     Public Sub MovesRowsBetweenTheGridsWithTheChosenCodes()
-        Dim objBrowser As Browser = SelectBatch(AddBatch(New Browser(11), "X-GRID", "115/11/02", "E001=100", "E002=200", "E003=300"), "X-GRID").Submit(parButton:="BtnEdit")
-        Dim objWindow As Browser = OpenImport(objBrowser)
+        Dim objBrowser As Browser = AddBatch(New Browser(11), "X-GRID", "115/11/02", "E001=100", "E002=200", "E003=300")
+        ' Another user starts a batch of the year meanwhile: the all-buttons of its window leave this batch's rows alone.
+        Dim objOtherWindow As Browser = OpenImport(New Browser(11).Open("FrmActPayee.aspx").Submit(parButton:="BtnAdd"))
+        Dim objWindow As Browser = OpenImport(SelectBatch(objBrowser, "X-GRID").Submit(parButton:="BtnEdit"))
         Dim Ticked = Function(strGrid As String, strEmpCode As String) Fields(Browser.IdIn(objWindow.Row(strGrid, strEmpCode), "ctl_Select"), "on")
         Assert.True(objWindow.Document.GetElementById(Browser.IdIn(objWindow.Row("GridView2", "E003"), "ctl_Select")).HasAttribute("disabled"))
 
@@ -82,8 +88,12 @@ Public Class ImportTests
 
         objWindow.Submit(parButton:="ReMoveAll")
         Assert.Equal(3, objWindow.Document.QuerySelectorAll("#GridView1 [id*='ctl_acnEmpCode']").Length)
+        objOtherWindow.Submit(Choices, "SelectedAll")
+        Assert.Equal(3, objWindow.Submit().Document.QuerySelectorAll("#GridView1 [id*='ctl_acnEmpCode']").Length)
         objWindow.Submit(Choices, "SelectedAll")
         Assert.Equal(3, objWindow.Document.QuerySelectorAll("#GridView2 [id*='ctl_acnEmpCode']").Length)
         Assert.Equal("一般行政", objWindow.Row("GridView2", "E002").Children(8).TextContent)
+        objOtherWindow.Submit(parButton:="ReMoveAll")
+        Assert.Equal(3, objWindow.Submit().Document.QuerySelectorAll("#GridView2 [id*='ctl_acnEmpCode']").Length)
     End Sub
 End Class

@@ -54,7 +54,7 @@ Namespace Global.UI.ActPayee.UC
             Dim dtPay As DataTable = GetDBTable(" Select PN.payName, PN.payCode, PN.payID, PN.payKind, PN.payEMail, PN.payAddress, PN.payTel1, PN.dptCode, DN.dptName " &
                 " , PB.paydDepositor, PB.paydDepositorNo, IsNull(NullIF(PB.paydBankName,''), BN.bnkBankName) As paydBankName, PB.paydBankNo, PB.paydBankSubNo " &
                 " From basPayName PN Left Join basPayBank PB On PB.payCode=PN.payCode Left Join codDepartName DN On DN.dptCode=PN.dptCode " &
-                " Left Join codBankName BN On BN.bnkBankNo=PB.paydBankNo Where PN.payCode=@parEmpCode ", colParams)
+                " Left Join codBankName BN On BN.bnkBankNo=PB.paydBankNo Where PN.payCode=@parEmpCode Order By PB.paydDepositorNo ", colParams)
             ' Each buffer column and the employee-record column it takes (no record: NULL).
             Dim strFields(,) As String = {{"acnEmpName", "payName"}, {"acnPayCode", "payCode"}, {"acnPayID", "payID"}, {"acnPayKind", "payKind"}, {"acnEMail", "payEMail"},
                 {"acnAddress", "payAddress"}, {"acnTel", "payTel1"}, {"acnDepCode", "dptCode"}, {"acnDepName", "dptName"}, {"acnDepositor", "paydDepositor"},
