@@ -35,7 +35,7 @@ Imports MyWebTools.ClientScriptBlockTool
 
 Partial Class FrmRemitDataCheck
     Inherits MyCoreTools.MyBasePage
-    Private Sub FrmActPayee_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+    Private Sub FrmRemitDataCheck_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
         '--- 檢查是否有登入驗證
         Me.CheckAuthentication = True
 
@@ -47,11 +47,11 @@ Partial Class FrmRemitDataCheck
 
     End Sub
 
-    Private Sub FrmActPayee_InitComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitComplete
+    Private Sub FrmRemitDataCheck_InitComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitComplete
 
     End Sub
 
-    Private Sub FrmActPayee_PreInit(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreInit
+    Private Sub FrmRemitDataCheck_PreInit(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreInit
 
     End Sub
 
@@ -89,11 +89,11 @@ Partial Class FrmRemitDataCheck
         End If
     End Sub
 
-    Private Sub FrmActPayee_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+    Private Sub FrmRemitDataCheck_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
 
     End Sub
 
-    Private Sub FrmActPayee_PreRenderComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmRemitDataCheck_PreRenderComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRenderComplete
 
     End Sub
 

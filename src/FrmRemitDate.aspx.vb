@@ -8,17 +8,17 @@ Partial Class FrmRemitDate
     ''' Set in Init so these page checks are in place before Load runs on every request, postbacks
     ''' included.
     ''' </summary>
-    Private Sub FrmActPayee_Init(sender As Object, e As EventArgs) Handles Me.Init
+    Private Sub FrmRemitDate_Init(sender As Object, e As EventArgs) Handles Me.Init
         Me.CheckAuthentication = True
         Me.CheckSession = True
         Me.AddMetaNoCache = True
     End Sub
 
-    Private Sub FrmActPayee_InitComplete(sender As Object, e As EventArgs) Handles Me.InitComplete 'Page回發時，Init 後載入繫結，處理因Binding後所致的問題
+    Private Sub FrmRemitDate_InitComplete(sender As Object, e As EventArgs) Handles Me.InitComplete 'Page回發時，Init 後載入繫結，處理因Binding後所致的問題
 
     End Sub
 
-    Private Sub FrmActPayee_PreInit(sender As Object, e As EventArgs) Handles Me.PreInit
+    Private Sub FrmRemitDate_PreInit(sender As Object, e As EventArgs) Handles Me.PreInit
 
     End Sub
 
@@ -37,11 +37,11 @@ Partial Class FrmRemitDate
         End If
     End Sub
 
-    Private Sub FrmActPayee_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
+    Private Sub FrmRemitDate_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
 
     End Sub
 
-    Private Sub FrmActPayee_PreRenderComplete(sender As Object, e As EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmRemitDate_PreRenderComplete(sender As Object, e As EventArgs) Handles Me.PreRenderComplete
 
     End Sub
 

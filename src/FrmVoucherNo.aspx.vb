@@ -36,7 +36,7 @@ Partial Public Class FrmVoucherNo
 
 #Region " Page Init "
 
-    Private Sub FrmActPayee_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+    Private Sub FrmVoucherNo_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
 
         CheckAuthentication = True '進行帳號權限驗証
 
@@ -50,11 +50,11 @@ Partial Public Class FrmVoucherNo
 
 #Region " Page Load "
 
-    Private Sub FrmActPayee_InitComplete(sender As Object, e As EventArgs) Handles Me.InitComplete
+    Private Sub FrmVoucherNo_InitComplete(sender As Object, e As EventArgs) Handles Me.InitComplete
 
     End Sub
 
-    Private Sub FrmActPayee_PreInit(sender As Object, e As EventArgs) Handles Me.PreInit
+    Private Sub FrmVoucherNo_PreInit(sender As Object, e As EventArgs) Handles Me.PreInit
 
     End Sub
 
@@ -82,11 +82,11 @@ Partial Public Class FrmVoucherNo
 
     End Sub
 
-    Private Sub FrmActPayee_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
+    Private Sub FrmVoucherNo_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
 
     End Sub
 
-    Private Sub FrmActPayee_PreRenderComplete(sender As Object, e As EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmVoucherNo_PreRenderComplete(sender As Object, e As EventArgs) Handles Me.PreRenderComplete
 
     End Sub
 
