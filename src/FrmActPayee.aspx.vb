@@ -453,7 +453,7 @@ Partial Public Class FrmActPayee
                         CheckTableName()
                         ActPayeeDtlTemp.DeleteSelectData(ctl_TableName.Value, Nothing, Nothing) '--清掉前一頁 
                         ActPayeeDtlTemp.DeleteUnSelectData(ctl_TableName.Value, Nothing, Nothing) '--清掉前一頁  
-                        actPayeeFun.SaveActPayeeDtlToTempTable(ctl_TableName.Value, CInt(MySessionTools.SessionManager.Default_Year), intAceNo, Nothing, Nothing) ' --搬資料 
+                        actPayeeFun.SaveActPayeeDtlToTempTable(ctl_TableName.Value, MySessionTools.SessionManager.Default_Year, intAceNo, Nothing, Nothing) ' --搬資料 
                         SetAllCtrlVariable()
                     End If
                 End If
@@ -479,7 +479,7 @@ Partial Public Class FrmActPayee
         If ctl_DtlPassFlag.Value = "1" Then
             Dim objDT As DataTable = objUCActPayeeDtl.DataSource
             AccPassProcess(objDT)
-            ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(CInt(MySessionTools.SessionManager.Default_Year), objUCActPayeeMain.AceNo, Nothing, Nothing)
+            ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, Nothing, Nothing)
             '--刪除暫存檔
             ActPayeeDtlTemp.DeleteSelectData(ctl_TableName.Value, Nothing, Nothing) '--清掉前一頁   
             ActPayeeDtlTemp.DeleteUnSelectData(ctl_TableName.Value, Nothing, Nothing) '--清掉前一頁  
@@ -564,7 +564,7 @@ Partial Public Class FrmActPayee
         CheckTableName()
         TBSessionID.Value = System.Guid.NewGuid.ToString() '--清掉前一頁
         ActPayeeDtlTemp.DeleteSelectData(ctl_TableName.Value, Nothing, Nothing) '--清掉前一頁 
-        actPayeeFun.SaveActPayeeDtlToTempTable(ctl_TableName.Value, CInt(MySessionTools.SessionManager.Default_Year), intAceNo, Nothing, Nothing) ' --搬資料 
+        actPayeeFun.SaveActPayeeDtlToTempTable(ctl_TableName.Value, MySessionTools.SessionManager.Default_Year, intAceNo, Nothing, Nothing) ' --搬資料 
 
         '---------------------------------------------
         objUCActPayeeDtl.DtlPass = True '--KEY 
@@ -634,11 +634,7 @@ Partial Public Class FrmActPayee
             ActPayeeFun.UpdateActPayeeDtlDepartData(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新明細檔的系所別
             ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新主檔筆數,金額
             If bolError Then objTrans.Commit()
-            Dim noDT As DataTable = Nothing
-            Dim noSqlCm As SqlCommand = Nothing
-            Dim noSqlCn As SqlConnection = Nothing
-            Dim noSqlTrans As SqlTransaction = Nothing
-            AccPassProcess(noDT, noSqlCm, noSqlCn, noSqlTrans)
+            AccPassProcess()
             strRtn = "Y"
         Catch ex As Exception
             If bolError Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
@@ -673,11 +669,7 @@ Partial Public Class FrmActPayee
             ActPayeeFun.UpdateActPayeeDtlDepartData(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新明細檔的系所別
             ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新主檔筆數,金額
             If bolError Then objTrans.Commit()
-            Dim noDT As DataTable = Nothing
-            Dim noSqlCm As SqlCommand = Nothing
-            Dim noSqlCn As SqlConnection = Nothing
-            Dim noSqlTrans As SqlTransaction = Nothing
-            AccPassProcess(noDT, noSqlCm, noSqlCn, noSqlTrans)
+            AccPassProcess()
             strRtn = "Y"
         Catch ex As Exception
             If bolError Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
@@ -697,10 +689,10 @@ Partial Public Class FrmActPayee
         End If
 
         If Me.PageAction = PageAction.Create Then
-            intAceYear = CInt(MySessionTools.SessionManager.Default_Year)
+            intAceYear = MySessionTools.SessionManager.Default_Year
             intAceNo = 0
         ElseIf Me.PageAction = PageAction.Insert OrElse Me.PageAction = PageAction.Update Then
-            intAceYear = CInt(MySessionTools.SessionManager.Default_Year)
+            intAceYear = MySessionTools.SessionManager.Default_Year
             intAceNo = objUCActPayeeMain.AceNo
         Else
             GetGridPKVal(intAceYear, intAceNo)
@@ -819,7 +811,7 @@ Partial Public Class FrmActPayee
             intAceNo = ExtenNum.ToMyInteger((ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "ctl_AceNo")).ToString) '編號
         End If
         '--一定要重載資料，否則無法更新--
-        Dim objSourceDt As DataTable = DB.ActPayee.DAT.DAL.ActPayeeMain.GetSelectDT(CInt(MySessionTools.SessionManager.Default_Year), intAceNo, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing) '-----撈資料 
+        Dim objSourceDt As DataTable = DB.ActPayee.DAT.DAL.ActPayeeMain.GetSelectDT(MySessionTools.SessionManager.Default_Year, intAceNo, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing) '-----撈資料 
         If objSourceDt.Rows.Count > 0 Then
             ctl_AcePassDate.Text = ExtenDate.ToMyChineseDate(objSourceDt.Rows(0)("acePassDate").ToString, EnumDate.DateSplitSymbol.Slash)
             ctl_AcePassFlag.Checked = ExtenBoolean.ToMyBoolean(objSourceDt.Rows(0)("acePassFlag").ToString)
@@ -833,11 +825,7 @@ Partial Public Class FrmActPayee
             '--顯示審核日期, 更新 
             With ctl_AcePassFlag '審核FLAG
                 If .Enabled AndAlso (Request.Form("__EVENTTARGET") = .UniqueID) Then '寫法1 ：只能觸發一次，若再點效果就跑不出來
-                    Dim noDT As DataTable = Nothing
-                    Dim noSqlCm As SqlCommand = Nothing
-                    Dim noSqlCn As SqlConnection = Nothing
-                    Dim noSqlTrans As SqlTransaction = Nothing
-                    AccPassProcess(noDT, noSqlCm, noSqlCn, noSqlTrans)
+                    AccPassProcess()
                 End If
             End With
         End If

@@ -130,8 +130,7 @@ Partial Class FrmRemitDate
         ' The fragment starts with And because it is appended to an existing where clause. Only
         ' first-level kinds are listed.
         Dim strSqlWhere As String = " And pekLevel =1" 'PayeeKind的層級要為第一層者
-        Dim strSql As String = strSqlWhere
-        Dim dtTable As DataTable = DB.ActPayee.DAT.DAL.CodActPayeeKind.GetSelectDataForDDL(strSql:=strSql)
+        Dim dtTable As DataTable = DB.ActPayee.DAT.DAL.CodActPayeeKind.GetSelectDataForDDL(strSql:=strSqlWhere)
         MyWebTools.DDLTools.BindData(ddlAceKind, dtTable, "......")
 
     End Sub
