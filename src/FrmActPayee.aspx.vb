@@ -592,19 +592,19 @@ Partial Public Class FrmActPayee
         Dim objConn As SqlConnection = Nothing
         Dim objCmd As SqlCommand = Nothing
         Dim objTrans As SqlTransaction = Nothing
-        Dim bolError As Boolean = DBSQLTool.CheckConnection(objCmd, objTrans, objConn)
+        Dim bolStartTrans As Boolean = DBSQLTool.CheckConnection(objCmd, objTrans, objConn)
         Try
             Dim intAceNo As Integer = ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "ctl_AceNo") '編號 
             '-----------------------------------------------------------------------------------
             objUCActPayeeDtl.DeleteData(objTrans)
             objUCActPayeeMain.DeleteData(objTrans)
             '------------------------------------------------------------------------------------
-            If bolError Then objTrans.Commit()
+            If bolStartTrans Then objTrans.Commit()
         Catch ex As Exception
-            If bolError Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
+            If bolStartTrans Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
             Throw ex
         Finally
-            If bolError Then DBSQLTool.CloseCn(objConn, objCmd, objTrans)
+            If bolStartTrans Then DBSQLTool.CloseCn(objConn, objCmd, objTrans)
         End Try
     End Sub
     '-----------------------------------------------------------------------------
@@ -612,7 +612,7 @@ Partial Public Class FrmActPayee
         Dim objConn As SqlConnection = Nothing
         Dim objCmd As SqlCommand = Nothing
         Dim objTrans As SqlTransaction = Nothing
-        Dim bolError As Boolean = DBSQLTool.CheckConnection(objCmd, objTrans, objConn)
+        Dim bolStartTrans As Boolean = DBSQLTool.CheckConnection(objCmd, objTrans, objConn)
         Dim strRtn As String
         Try
             Dim intAceNo As Integer = ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "ctl_AceNo") '編號 
@@ -633,14 +633,14 @@ Partial Public Class FrmActPayee
             ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新主檔筆數,金額
             ActPayeeFun.UpdateActPayeeDtlDepartData(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新明細檔的系所別
             ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新主檔筆數,金額
-            If bolError Then objTrans.Commit()
+            If bolStartTrans Then objTrans.Commit()
             AccPassProcess()
             strRtn = "Y"
         Catch ex As Exception
-            If bolError Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
+            If bolStartTrans Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
             strRtn = "N"
         Finally
-            If bolError Then DBSQLTool.CloseCn(objConn, objCmd, objTrans)
+            If bolStartTrans Then DBSQLTool.CloseCn(objConn, objCmd, objTrans)
         End Try
         Return strRtn
     End Function
@@ -649,7 +649,7 @@ Partial Public Class FrmActPayee
         Dim objConn As SqlConnection = Nothing
         Dim objCmd As SqlCommand = Nothing
         Dim objTrans As SqlTransaction = Nothing
-        Dim bolError As Boolean = DBSQLTool.CheckConnection(objCmd, objTrans, objConn)
+        Dim bolStartTrans As Boolean = DBSQLTool.CheckConnection(objCmd, objTrans, objConn)
         Dim strRtn As String
         Try
             '---------------------------------------------
@@ -668,14 +668,14 @@ Partial Public Class FrmActPayee
             ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新主檔筆數,金額
             ActPayeeFun.UpdateActPayeeDtlDepartData(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新明細檔的系所別
             ActPayeeFun.UpdteActPayeeMainDataCntAndMoney(MySessionTools.SessionManager.Default_Year, objUCActPayeeMain.AceNo, objConn, objTrans) '更新主檔筆數,金額
-            If bolError Then objTrans.Commit()
+            If bolStartTrans Then objTrans.Commit()
             AccPassProcess()
             strRtn = "Y"
         Catch ex As Exception
-            If bolError Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
+            If bolStartTrans Then objTrans.Rollback() : MyWebTools.WebMsgBox.Show(ex.Message)
             strRtn = "N"
         Finally
-            If bolError Then DBSQLTool.CloseCn(objConn, objCmd, objTrans)
+            If bolStartTrans Then DBSQLTool.CloseCn(objConn, objCmd, objTrans)
         End Try
         Return strRtn
     End Function
@@ -832,7 +832,7 @@ Partial Public Class FrmActPayee
     End Sub
     '--************************************************************************
     Private Sub AccPassProcess(Optional ByRef parDT As DataTable = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing)
-        Dim bolError As Boolean = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
+        Dim bolStartTrans As Boolean = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
         Try
             '----Parameters----
             Dim intAceYear As Integer = intDefYear
@@ -852,16 +852,16 @@ Partial Public Class FrmActPayee
                 strAcePassDateW = ""
             End If
             DB.ActPayee.DAT.actPayeeFun.UpdateActPayeeMainAcePassFlag(intAceYear, intAceNo, strAcePassFlag, strAcePassDateW, MySessionTools.SessionManager.Login_UserName, strAcePassNowDT, "", parSqlCn, parSqlCm, parSqlTrans)
-            If bolError Then parSqlTrans.Commit()
+            If bolStartTrans Then parSqlTrans.Commit()
         Catch ex As Exception
-            If bolError Then
+            If bolStartTrans Then
                 MyWebTools.WebMsgBox.Show(ex.Message)
                 parSqlTrans.Rollback()
             Else
                 Throw ex
             End If
         Finally
-            If bolError Then
+            If bolStartTrans Then
                 parSqlCm.Dispose()
                 DBSQLTool.CloseCn(parSqlCn)
             End If

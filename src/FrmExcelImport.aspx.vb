@@ -558,11 +558,11 @@ Public Class FrmExcelImport
         If e.Row.RowType = DataControlRowType.DataRow Then
             ' Empty BoundField cells render as "&nbsp;", so it is stripped before the emptiness
             ' test.
-            Dim s As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_acnEmpCode") & "").Replace("&nbsp;", "")
-            Dim s1 As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_AcnDepositorNo") & "").Replace("&nbsp;", "")
+            Dim strEmpCode As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_acnEmpCode") & "").Replace("&nbsp;", "")
+            Dim strDepositorNo As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_AcnDepositorNo") & "").Replace("&nbsp;", "")
             ' A row without an employee code or depositor account is unticked and locked, so it
             ' cannot be picked.
-            If s1 = "" OrElse s = "" Then
+            If strDepositorNo = "" OrElse strEmpCode = "" Then
                 Dim chkSelect As CheckBox = MyWebTools.ObjCtrlTool.FindCtrl(e.Row, "ctl_Select")
                 MyWebTools.ObjCtrlTool.SetCtrlVal(chkSelect, False)
                 MyWebTools.ObjCtrlTool.SetCtrlEnabled(chkSelect, False)
@@ -713,11 +713,11 @@ Public Class FrmExcelImport
         '----------處理Row帶入資料問題
 
         If e.Row.RowType = DataControlRowType.DataRow Then
-            Dim s As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_acnEmpCode") & "").Replace("&nbsp;", "")
-            Dim s1 As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_AcnDepositorNo") & "").Replace("&nbsp;", "")
+            Dim strEmpCode As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_acnEmpCode") & "").Replace("&nbsp;", "")
+            Dim strDepositorNo As String = Trim(MyWebTools.ObjCtrlTool.GetCtrlVal(e.Row, "ctl_AcnDepositorNo") & "").Replace("&nbsp;", "")
             ' Same rule as GridView1: rows missing an employee code or a depositor account cannot
             ' be ticked.
-            If s1 = "" OrElse s = "" Then
+            If strDepositorNo = "" OrElse strEmpCode = "" Then
                 Dim chkSelect As CheckBox = MyWebTools.ObjCtrlTool.FindCtrl(e.Row, "ctl_Select")
                 MyWebTools.ObjCtrlTool.SetCtrlVal(chkSelect, False)
                 MyWebTools.ObjCtrlTool.SetCtrlEnabled(chkSelect, False)

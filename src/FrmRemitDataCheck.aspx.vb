@@ -203,9 +203,9 @@ Partial Class FrmRemitDataCheck
 #Region " 載入下拉舉單資料 "
     Private Sub LoadDDLAceKind()
         '費用種類代碼
-        Dim strOrderBy As String = " And pekLevel =1"
+        Dim strSqlWhere As String = " And pekLevel =1"
         Dim dt As DataTable
-        dt = DB.ActPayee.DAT.DAL.CodActPayeeKind.GetSelectDataForDDL(Nothing, Nothing, strOrderBy, Nothing, Nothing, Nothing, Nothing, Nothing)
+        dt = DB.ActPayee.DAT.DAL.CodActPayeeKind.GetSelectDataForDDL(Nothing, Nothing, strSqlWhere, Nothing, Nothing, Nothing, Nothing, Nothing)
         BindData(ddlAceKind, dt, "......", Nothing, False, False)
     End Sub
 
@@ -216,8 +216,8 @@ Partial Class FrmRemitDataCheck
     End Sub
 
     Protected Sub btnCheckData_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCheckData.Click
-        Dim _year As Integer = 0
-        Dim No As Integer = 0
+        Dim intAceYear As Integer = 0
+        Dim intAceNo As Integer = 0
         Dim Conn As SqlClient.SqlConnection = Nothing
         Dim Cmd As SqlClient.SqlCommand = Nothing
         Dim Trans As SqlClient.SqlTransaction = Nothing
@@ -231,12 +231,12 @@ Partial Class FrmRemitDataCheck
                 ' All selected rows share one connection and one transaction. Any failure,
                 ' including CInt on non-numeric label text, rolls back every row.
                 If GetCtrlVal(gvr, "CBdgSelect") = True Then
-                    _year = CInt(GetCtrlVal(gvr, "LBdgAceYear"))
+                    intAceYear = CInt(GetCtrlVal(gvr, "LBdgAceYear"))
                     ' The batch number is read from the label's tooltip, not from its text.
-                    No = CInt(GetCtrlToolTip(gvr, "LBdgAceWordNum"))
+                    intAceNo = CInt(GetCtrlToolTip(gvr, "LBdgAceWordNum"))
                     ' Rows whose year or number is not positive are skipped without any message.
-                    If _year > 0 AndAlso No > 0 Then
-                        UpdateCheckFlag(_year, No, Conn, Trans)
+                    If intAceYear > 0 AndAlso intAceNo > 0 Then
+                        UpdateCheckFlag(intAceYear, intAceNo, Conn, Trans)
                     End If
                 End If
             Next
@@ -293,8 +293,8 @@ Partial Class FrmRemitDataCheck
         GetDBExec(strQuery.ToString, objParams, parSqlCn, parSqlTrans)
     End Sub
     Protected Sub btnCancelCheck_Click(sender As Object, e As EventArgs) Handles btnCancelCheck.Click
-        Dim _year As Integer = 0
-        Dim No As Integer = 0
+        Dim intAceYear As Integer = 0
+        Dim intAceNo As Integer = 0
         Dim Conn As SqlClient.SqlConnection = Nothing
         Dim Cmd As SqlClient.SqlCommand = Nothing
         Dim Trans As SqlClient.SqlTransaction = Nothing
@@ -308,10 +308,10 @@ Partial Class FrmRemitDataCheck
                 If GetCtrlVal(gvr, "CBdgSelect") = True Then
                     ' This works the same as the check handler: parsing or update errors roll back
                     ' every selected row together.
-                    _year = CInt(GetCtrlVal(gvr, "LBdgAceYear"))
-                    No = CInt(GetCtrlToolTip(gvr, "LBdgAceWordNum"))
-                    If _year > 0 AndAlso No > 0 Then
-                        UpdateCancelCheckFlag(_year, No, Conn, Trans)
+                    intAceYear = CInt(GetCtrlVal(gvr, "LBdgAceYear"))
+                    intAceNo = CInt(GetCtrlToolTip(gvr, "LBdgAceWordNum"))
+                    If intAceYear > 0 AndAlso intAceNo > 0 Then
+                        UpdateCancelCheckFlag(intAceYear, intAceNo, Conn, Trans)
                     End If
                 End If
             Next

@@ -163,10 +163,10 @@ Partial Public Class FrmVoucherNo
 
     Private Sub LoadDDLAceKind()
         ' Only level-1 expense kinds are offered.
-        Dim parWhr = " And pekLevel =1"
+        Dim strSqlWhere = " And pekLevel =1"
 
         Dim dt As DataTable = DB.ActPayee.DAT.DAL.CodActPayeeKind _
-            .GetSelectDataForDDL(Nothing, Nothing, parWhr)
+            .GetSelectDataForDDL(Nothing, Nothing, strSqlWhere)
 
         DDLTools.BindData(ddlAceKind, dt, , , False)
     End Sub
@@ -188,7 +188,7 @@ Partial Public Class FrmVoucherNo
         Dim cn As SqlClient.SqlConnection = Nothing
         Dim Cmd As SqlClient.SqlCommand = Nothing
         Dim Trans As SqlClient.SqlTransaction = Nothing
-        Dim blnIsOuterCmd As Boolean = CheckConnection(Cmd, Trans, cn)
+        Dim bolStartTrans As Boolean = CheckConnection(Cmd, Trans, cn)
         Try
             For Each GvRow As GridViewRow In GridView1.Rows
                 ' Only ticked rows are saved. The batch number comes from the label's tooltip, not
